@@ -4,7 +4,7 @@ Imports System.Reflection
 Imports System.Xml.Linq
 
 Namespace Foxtable
-    Public Module Host
+    Partial Public Module Host
         Private ReadOnly _bindings As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly _assemblies As New Dictionary(Of String, Assembly)
 

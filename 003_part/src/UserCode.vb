@@ -49,6 +49,7 @@ Public Sub InitializeConfig() '初始化
     End If
     ' One save covers all the rows added above.
     DataTables("lsconf").Save()
+    Vars("rjmc") = DataTables("lsconf").Find("f_vkey='rjmc'")("F_VAL")
 End Sub
 ''' <summary>
 ''' For non-developers, switching to zjwl1 or fssr1 sends them to the main form instead. Developers

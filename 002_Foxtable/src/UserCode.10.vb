@@ -11,7 +11,7 @@ Partial Public Module UserCode
         End If
         Dim dr As Row
         dr = OO_00oOO.Tables("zjwl1").Current
-        OO_00oOO.Vars("djbh") = dr("编号")
+        OO_00oOO.Vars("djbh1") = dr("编号")
         Dim ChildRows As List(Of Foxtable.DataRow), ChildRow, ChildRow1 As Foxtable.DataRow
 
         ' When del_shenhedj is False, audited receipts stay locked. Otherwise the audit flag is

@@ -4,9 +4,11 @@ Namespace Foxtable
         ''' <summary>The System.Data.DataTable that holds the rows.</summary>
         Public ReadOnly Property BaseTable As System.Data.DataTable
         Public ReadOnly Property Name As String
+        ''' <summary>Wraps any System.Data.DataTable; its data events fire under this name.</summary>
         Public Sub New(name As String, base As System.Data.DataTable)
             Me.Name = name
             BaseTable = base
+            Hook()
         End Sub
     End Class
 
@@ -27,5 +29,7 @@ Namespace Foxtable
     End Class
 
     Partial Public Module OO_00oOO
+        ''' <summary>The project's tables: DataTables("fssr1").</summary>
+        Public ReadOnly Property DataTables As New DataTableCollection
     End Module
 End Namespace

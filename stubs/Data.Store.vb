@@ -53,6 +53,11 @@ Namespace Foxtable
                 Dim relName = If(DataSet.Relations.Contains(c.TableName), p.TableName & "." & c.TableName, c.TableName)
                 DataSet.Relations.Add(New System.Data.DataRelation(relName, p.Columns(r.@ParentColumn), c.Columns(r.@ChildColumn), False))
             Next
+            For Each t In projectXml.Elements("Table")
+                For Each c In t.Elements("Column").Where(Function(x) x.@Expression IsNot Nothing)
+                    DataSet.Tables(t.@Name).Columns(c.@Name).Expression = c.@Expression
+                Next
+            Next
         End Sub
 
         Public Shared Sub Close()
@@ -122,6 +127,7 @@ Namespace Foxtable
                     cols.Add(cname)
                     Dim c = t.Columns.Add(cname, ColumnType(CStr(If(TypeOf rd("type") Is DBNull, "", rd("type")))))
                     If c.DataType Is GetType(Boolean) Then c.DefaultValue = False
+                    If Convert.ToInt64(rd("pk")) = 1 AndAlso c.DataType Is GetType(Integer) Then c.AutoIncrement = True
                     Dim dflt = TryCast(rd("dflt_value"), String)
                     If dflt IsNot Nothing AndAlso c.DataType IsNot GetType(Boolean) Then
                         Try
@@ -155,6 +161,9 @@ Namespace Foxtable
             End Using
             t.EndLoadData()
             t.AcceptChanges()
+            For Each c In t.Columns.Cast(Of System.Data.DataColumn).Where(Function(x) x.AutoIncrement)
+                c.AutoIncrementSeed = 1 + t.Rows.Cast(Of System.Data.DataRow).Select(Function(r) CLng(r(c))).DefaultIfEmpty(0).Max()
+            Next
             ft.Quiet = False
             Return ft
         End Function

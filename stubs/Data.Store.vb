@@ -89,8 +89,9 @@ Namespace Foxtable
             Return GetType(String)
         End Function
 
-        ''' <summary>A database value as the column's type (dates from 'yyyy-MM-dd' text, booleans from -1/0).</summary>
+        ''' <summary>A database value as the column's type (dates from 'yyyy-MM-dd' text, booleans from -1/0; a null boolean is False, as Jet's Yes/No).</summary>
         Friend Shared Function FromDb(v As Object, type As Type) As Object
+            If (v Is Nothing OrElse TypeOf v Is DBNull) AndAlso type Is GetType(Boolean) Then Return False
             If v Is Nothing OrElse TypeOf v Is DBNull OrElse type Is GetType(Object) OrElse v.GetType() Is type Then Return If(v, DBNull.Value)
             If type Is GetType(Date) AndAlso TypeOf v Is String Then Return Date.Parse(CStr(v), CultureInfo.InvariantCulture)
             If type Is GetType(Boolean) AndAlso Not TypeOf v Is String Then Return Convert.ToDouble(v) <> 0

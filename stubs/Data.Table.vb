@@ -61,8 +61,10 @@ Namespace Foxtable
             Return t
         End Function
 
+        ''' <summary>The first wrapper of a base table owns its events (wrap a project table again and it stays silent).</summary>
         Private Sub Hook()
-            _byBase.Remove(BaseTable)
+            Dim owner As DataTable = Nothing
+            If _byBase.TryGetValue(BaseTable, owner) Then Return
             _byBase.Add(BaseTable, Me)
             AddHandler BaseTable.TableNewRow, AddressOf OnNewRow
             AddHandler BaseTable.RowChanged, AddressOf OnRowChanged

@@ -201,13 +201,23 @@ Namespace Foxtable
             If _redraw = 0 Then BaseTable.EndLoadData()
         End Sub
 
-        ''' <summary>A separate copy of the rows under another name (a form's own table); it saves to the same source.</summary>
+        ''' <summary>A separate copy of the rows under another name (a form's own table; computed columns become plain); it saves to the same source.</summary>
         Public Function Copy(name As String) As DataTable
-            Dim t As New DataTable(name, BaseTable.Copy()) With {.SourceName = SourceName, .ConnectionName = ConnectionName}
+            Dim b As New System.Data.DataTable(name)
+            For Each c As System.Data.DataColumn In BaseTable.Columns
+                Dim k = b.Columns.Add(c.ColumnName, c.DataType)
+                k.DefaultValue = c.DefaultValue
+                k.AutoIncrement = c.AutoIncrement
+                k.AutoIncrementSeed = c.AutoIncrementSeed
+            Next
+            For Each r As System.Data.DataRow In BaseTable.Rows
+                b.ImportRow(r)
+            Next
+            Dim t As New DataTable(name, b) With {.SourceName = SourceName, .ConnectionName = ConnectionName}
             For i = 0 To BaseTable.Rows.Count - 1
-                Dim a = DataRow.Wrap(BaseTable.Rows(i)), b = DataRow.Wrap(t.BaseTable.Rows(i))
-                b.RowId = a.RowId
-                b.SetLock(a.Locked, a.LockDirty)
+                Dim a = DataRow.Wrap(BaseTable.Rows(i)), w = DataRow.Wrap(t.BaseTable.Rows(i))
+                w.RowId = a.RowId
+                w.SetLock(a.Locked, a.LockDirty)
             Next
             Return t
         End Function

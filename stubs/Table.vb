@@ -15,6 +15,7 @@ Namespace Foxtable
         Private _source As Table
         Private _grandTotal As Boolean
         Private _tipCell As DataGridViewCell
+        Private _lastPos As Integer = -2, _lastRow As System.Data.DataRow
         Private ReadOnly _colMap As New Dictionary(Of String, Col)(StringComparer.OrdinalIgnoreCase)
         Friend ReadOnly CheckedRows As New HashSet(Of System.Data.DataRow)
 
@@ -27,9 +28,9 @@ Namespace Foxtable
             _Name = name
             _Grid = New C1.Win.C1FlexGrid.C1FlexGridBase With {.AllowUserToAddRows = False, .AllowUserToDeleteRows = False, .Dock = DockStyle.Fill}
             HookGrid()
-            If String.IsNullOrEmpty(source) Then
-                UseBindingSource(BindingSource)
-            ElseIf source.Contains(".") AndAlso Not String.Equals(source, name, StringComparison.OrdinalIgnoreCase) Then
+            UseBindingSource(BindingSource)
+            If String.IsNullOrEmpty(source) Then Return
+            If source.Contains(".") AndAlso Not String.Equals(source, name, StringComparison.OrdinalIgnoreCase) Then
                 _source = Tables(source)
                 UseBindingSource(_source.BindingSource)
             ElseIf source.Contains(".") Then
@@ -51,21 +52,41 @@ Namespace Foxtable
         End Sub
 
         Private Sub UseBindingSource(bs As BindingSource)
+            RemoveHandler BindingSource.CurrentChanged, AddressOf Moved
+            RemoveHandler BindingSource.PositionChanged, AddressOf Moved
+            RemoveHandler BindingSource.ListChanged, AddressOf ListChanged
             BindingSource = bs
-            AddHandler bs.CurrentChanged, Sub() Host.Fire(Name, "PositionChanged", New TableEventArgs(Me))
-            AddHandler bs.ListChanged, Sub() UpdateTotals()
+            AddHandler bs.CurrentChanged, AddressOf Moved
+            AddHandler bs.PositionChanged, AddressOf Moved
+            AddHandler bs.ListChanged, AddressOf ListChanged
             Grid.DataSource = bs
+        End Sub
+
+        Private Sub ListChanged(sender As Object, e As EventArgs)
+            UpdateTotals()
+        End Sub
+
+        ''' <summary>PositionChanged fires when the position or the row at it changes (not on edits).</summary>
+        Private Sub Moved(sender As Object, e As EventArgs)
+            Dim p = Position, r = If(p >= 0, RowAt(p), Nothing)
+            If p = _lastPos AndAlso r Is _lastRow Then Return
+            _lastPos = p
+            _lastRow = r
+            Host.Fire(Name, "PositionChanged", New TableEventArgs(Me))
         End Sub
 
         Private Sub Bind(view As System.Data.DataView)
             _view = view
             ApplyFilter()
-            If _source IsNot Nothing OrElse Grid.DataSource Is Nothing Then
+            Grid.EndEdit()
+            Dim first = Grid.Columns.GetFirstColumn(DataGridViewElementStates.Visible)
+            If Grid.RowCount > 0 AndAlso first IsNot Nothing Then Grid.CurrentCell = Grid(first.Index, 0) ' else Mono keeps the old column
+            Grid.CurrentCell = Nothing
+            Grid.DataSource = Nothing
+            If _source IsNot Nothing Then
                 _source = Nothing
-                BindingSource = New BindingSource With {.DataSource = view}
-                UseBindingSource(BindingSource)
+                UseBindingSource(New BindingSource With {.DataSource = view})
             Else
-                Grid.DataSource = Nothing
                 BindingSource.DataSource = view
                 Grid.DataSource = BindingSource
             End If
@@ -295,12 +316,21 @@ Namespace Foxtable
                 AddHandler .CellFormatting, AddressOf OnFormatting
                 AddHandler .CellPainting, AddressOf OnPainting
                 AddHandler .CellMouseClick, AddressOf OnCellClick
+                AddHandler .DataBindingComplete, Sub() HideInternalColumns()
                 AddHandler .KeyDown, Sub(s As Object, e As KeyEventArgs) If e.KeyCode = Keys.F4 AndAlso .CurrentCell IsNot Nothing Then CellButton(.CurrentCell.RowIndex, .CurrentCell.ColumnIndex)
                 AddHandler .DataError, Sub(s As Object, e As DataGridViewDataErrorEventArgs)
                                            e.ThrowException = False
                                            MessageBox.Show(e.Exception.Message, Name)
                                        End Sub
             End With
+        End Sub
+
+        ''' <summary>Columns the host keeps for itself (_Identifier, _Locked) are not shown.</summary>
+        Private Sub HideInternalColumns()
+            For Each gc As DataGridViewColumn In Grid.Columns
+                If gc.DataPropertyName.StartsWith("_") Then gc.Visible = False
+            Next
+            UpdateTotals()
         End Sub
 
         ''' <summary>Fires a table event under the table's name, else under the name of the view it shows.</summary>

@@ -491,6 +491,10 @@ Namespace Foxtable
             DataRow.Reject()
         End Sub
 
+        Public Sub Save()
+            DataRow.Save()
+        End Sub
+
         ''' <summary>The row's tick in the form grid's check-box column.</summary>
         Public Property Checked As Boolean
             Get

@@ -108,6 +108,7 @@ Namespace Foxtable
                 _data = If(TryCast(value, DataTable), New DataTable(Name, DirectCast(value, System.Data.DataTable)))
                 _filter = ""
                 _keyFilter = Nothing
+                _colMap.Clear()
                 Bind(New System.Data.DataView(_data.BaseTable))
             End Set
         End Property
@@ -331,6 +332,7 @@ Namespace Foxtable
                 If gc.DataPropertyName.StartsWith("_") Then gc.Visible = False
             Next
             UpdateTotals()
+            SyncChecks()
         End Sub
 
         ''' <summary>Fires a table event under the table's name, else under the name of the view it shows.</summary>
@@ -383,13 +385,9 @@ Namespace Foxtable
             End If
         End Sub
 
-        ''' <summary>DrawCell chooses a style of project.xml (&lt;Style Name BackColor ForeColor&gt;); the check column shows Row.Checked.</summary>
+        ''' <summary>DrawCell chooses a style of project.xml (&lt;Style Name BackColor ForeColor&gt;); </summary>
         Private Sub OnFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs)
             If e.RowIndex < 0 OrElse e.RowIndex >= BindingSource.Count Then Return
-            If Grid.Columns(e.ColumnIndex).Name = "_check" Then
-                e.Value = CheckedRows.Contains(RowAt(e.RowIndex))
-                Return
-            End If
             If Not IsBound("DrawCell") Then Return
             Dim a = DirectCast(CellEvent("DrawCell", e.RowIndex, ColAt(e.ColumnIndex)), DrawCellEventArgs)
             If a Is Nothing OrElse String.IsNullOrEmpty(a.Style) OrElse Host.ProjectXml Is Nothing Then Return
@@ -418,7 +416,6 @@ Namespace Foxtable
             ElseIf Grid.Columns(e.ColumnIndex).Name = "_check" Then
                 Dim r As New Row(Me, RowAt(e.RowIndex))
                 r.Checked = Not r.Checked
-                Grid.InvalidateCell(e.ColumnIndex, e.RowIndex)
             ElseIf e.X >= Grid.Columns(e.ColumnIndex).Width - 18 AndAlso IsBound("CellButtonClick") Then
                 CellButton(e.RowIndex, e.ColumnIndex)
             End If
@@ -436,6 +433,14 @@ Namespace Foxtable
             If e.ContextMenu IsNot Nothing AndAlso Grid.Visible Then e.ContextMenu.Show(Grid, at)
             Return e.ContextMenu
         End Function
+
+        ''' <summary>The check-box column shows Row.Checked.</summary>
+        Friend Sub SyncChecks()
+            If Not Grid.Columns.Contains("_check") Then Return
+            For i = 0 To Math.Min(Grid.RowCount, BindingSource.Count) - 1
+                Grid("_check", i).Value = CheckedRows.Contains(RowAt(i))
+            Next
+        End Sub
 
         ''' <summary>Form tables get a check-box column for GetCheckedRows.</summary>
         Friend Sub AddCheckColumn()
@@ -502,6 +507,7 @@ Namespace Foxtable
             End Get
             Set(value As Boolean)
                 If value Then _table.CheckedRows.Add(BaseRow) Else _table.CheckedRows.Remove(BaseRow)
+                _table.SyncChecks()
             End Set
         End Property
     End Class

@@ -2,7 +2,7 @@
 ' and the Forms collection. The loader: each element builds its control (stacked in flow panels), plain attributes
 ' set properties, "NNN:Handler" attributes bind events (Host.Bind form or "form/control"; a <Table>'s to the table),
 ' Binding="table.column" binds a control, <Table Source=".."> is a form table (Tables.CreateFormTable),
-' <DropDownBox DropDownForm="form">, <ListView Items="text:imageKey|..." LargeImageList="NNN:Field">.
+' <DropDownBox DropForm="form">, <ListView ImageList="NNN:Field"><Row Text=".." ImageIndex="n"/></ListView>.
 Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
@@ -122,6 +122,7 @@ Namespace Foxtable.WinForm
             _text = _base.Text
             Dim binds As New List(Of Tuple(Of ControlBase, String))
             AddChildren(Xml, root, binds)
+            Unflow(root)
             For Each b In binds
                 b.Item1.Bind(b.Item2)
             Next
@@ -150,8 +151,10 @@ Namespace Foxtable.WinForm
                 Dim kind = el.Name.LocalName
                 Dim name = CStr(el.Attribute("Name"))
                 If kind = "Table" Then
+                    If Not name.StartsWith(Me.Name & "_", StringComparison.OrdinalIgnoreCase) Then name = Me.Name & "_" & name
                     Dim t = Tables.CreateFormTable(name, CStr(el.Attribute("Source")), Me)
                     _tables.Add(name)
+                    t.Grid.Dock = SWF.DockStyle.None
                     t.Grid.Size = New Drawing.Size(700, 250)
                     For Each a In el.Attributes()
                         If HandlerRef.IsMatch(a.Value) Then
@@ -160,7 +163,7 @@ Namespace Foxtable.WinForm
                             SetProp({t, t.Grid}, a)
                         End If
                     Next
-                    parent.Controls.Add(t.Grid)
+                    Place(parent, t.Grid)
                     Controls.Add(name, t)
                     Continue For
                 End If
@@ -173,33 +176,50 @@ Namespace Foxtable.WinForm
                     If an = "Name" Then
                     ElseIf an = "Binding" Then
                         binds.Add(Tuple.Create(c, a.Value))
-                    ElseIf an = "Items" Then
-                        For Each it In a.Value.Split("|"c)
-                            Dim p = it.Split(":"c)
-                            DirectCast(c.Base, SWF.ListView).Items.Add(p(0), If(p.Length > 1, p(1), ""))
-                        Next
-                    ElseIf HandlerRef.IsMatch(a.Value) AndAlso c.Base.GetType().GetProperty(an) Is Nothing Then
-                        Bind(name, an, a.Value)
-                    ElseIf HandlerRef.IsMatch(a.Value) Then
+                    ElseIf an = "ImageList" Then
                         Dim p = a.Value.Split(":"c)
                         Dim mt = Assembly.Load("Part" & p(0)).GetTypes().First(Function(ty) ty.Name = "UserCode")
-                        c.Base.GetType().GetProperty(an).SetValue(c.Base, mt.GetField(p(1), BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing))
+                        Dim il = DirectCast(mt.GetField(p(1), BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), SWF.ImageList)
+                        DirectCast(c.Base, SWF.ListView).LargeImageList = il
+                        DirectCast(c.Base, SWF.ListView).SmallImageList = il
+                    ElseIf HandlerRef.IsMatch(a.Value) Then
+                        Bind(name, an, a.Value)
                     Else
                         SetProp({c, c.Base}, a)
                     End If
                 Next
                 If name IsNot Nothing Then Controls.Add(name, c)
-                parent.Controls.Add(c.Base)
+                Place(parent, c.Base)
+                For Each r In el.Elements("Row")
+                    DirectCast(c.Base, SWF.ListView).Items.Add(New SWF.ListViewItem(r.@Text, CInt(If(r.@ImageIndex, "-1"))))
+                Next
                 Dim box = TryCast(c, Container)
                 If box IsNot Nothing AndAlso TypeOf c Is SplitContainer Then
                     Dim s = DirectCast(c.Base, SWF.SplitContainer)
                     For Each p In el.Elements()
-                        AddChildren(p, Pane(If(p.Name.LocalName = "Panel1", s.Panel1, s.Panel2)), binds)
+                        Dim pn = Pane(If(p.Name.LocalName = "Panel1", s.Panel1, s.Panel2))
+                        AddChildren(p, pn, binds)
+                        Unflow(pn)
                     Next
                 ElseIf box IsNot Nothing Then
                     AddChildren(el, box.Inner, binds)
                 End If
             Next
+        End Sub
+
+        ''' <summary>Adds a control to a flow panel; a docked one to the panel's container.</summary>
+        Private Shared Sub Place(parent As SWF.Control, c As SWF.Control)
+            If c.Dock = SWF.DockStyle.None OrElse parent.Parent Is Nothing Then
+                parent.Controls.Add(c)
+            Else
+                parent.Parent.Controls.Add(c)
+                c.BringToFront()
+            End If
+        End Sub
+
+        ''' <summary>Removes a flow panel left empty (its children docked in its parent).</summary>
+        Private Shared Sub Unflow(p As SWF.Control)
+            If p.Controls.Count = 0 Then p.Parent.Controls.Remove(p)
         End Sub
 
         ''' <summary>A flow panel filling a container's client area.</summary>

@@ -365,11 +365,11 @@ Namespace Foxtable.WinForm
         Public Property File As String
     End Class
 
-    ''' <summary>A box with a button that opens a form (DropDownForm) as its drop-down; that form's DropDownBox is this.</summary>
+    ''' <summary>A box with a button that opens a form (DropForm) as its drop-down; that form's DropDownBox is this.</summary>
     Public Class DropDownBox
         Inherits ControlBase
         Private ReadOnly _tb As New SWF.TextBox With {.Width = 130}
-        Public Property DropDownForm As String
+        Public Property DropForm As String
 
         Public Sub New()
             MyBase.New(New SWF.FlowLayoutPanel With {.AutoSize = True, .WrapContents = False, .Margin = New SWF.Padding(0)})
@@ -400,14 +400,14 @@ Namespace Foxtable.WinForm
         ''' <summary>Opens the drop-down form under the box (the "..." button; a test calls it).</summary>
         Public Sub OpenDropDown()
             If Fire("DropDownOpening", New ControlEventArgs).Cancel Then Return
-            Dim f = Forms(DropDownForm)
+            Dim f = Forms(DropForm)
             f.DropDownBox = Me
             Dim p = Base.PointToScreen(New Point(0, Base.Height))
             f.Open(p.X, p.Y)
         End Sub
 
         Public Sub CloseDropdown()
-            Dim f = Forms(DropDownForm)
+            Dim f = Forms(DropForm)
             If f.Opened Then f.Close()
             Fire("DropDownClosed", New ControlEventArgs)
         End Sub

@@ -402,7 +402,7 @@ Namespace Foxtable.WinForm
         End Sub
         Public Function Add(name As String, text As String, Optional image As String = "") As TopicPage
             Dim p As New TopicPage(_bar, name)
-            _bar.Place(New SWF.Label With {.Text = text, .AutoSize = True, .Font = New Font(SWF.Control.DefaultFont, FontStyle.Bold), .Image = If(image = "", Nothing, GetImage(image)), .ImageAlign = ContentAlignment.MiddleLeft, .Padding = New SWF.Padding(18, 4, 0, 0)})
+            _bar.Place(New SWF.Label With {.Text = text, .AutoSize = True, .Font = New Font(SWF.Control.DefaultFont, FontStyle.Bold), .Margin = New SWF.Padding(4, 6, 0, 0)})
             _pages.Add(p)
             Return p
         End Function
@@ -435,7 +435,7 @@ Namespace Foxtable.WinForm
         End Sub
         Public Function Add(name As String, text As String, Optional image As String = "") As TopicLink
             Dim l As New TopicLink With {.Name = name, .Text = text}
-            Dim ll As New SWF.LinkLabel With {.Text = text, .AutoSize = True, .Padding = New SWF.Padding(12, 2, 0, 0)}
+            Dim ll As New SWF.LinkLabel With {.Text = text, .AutoSize = True, .Margin = New SWF.Padding(16, 2, 0, 0)}
             AddHandler ll.LinkClicked, Sub() _bar.OnLink(_page, l)
             _bar.Place(ll)
             _links.Add(l)

@@ -53,7 +53,14 @@ Namespace Foxtable.WinForm
                 Return
             End If
             Build()
-            FireEvent(Nothing, "AfterLoad", New FormEventArgs, Nothing)
+            Try
+                FireEvent(Nothing, "AfterLoad", New FormEventArgs, Nothing)
+            Catch
+                Dim f = _base
+                Teardown()
+                f.Dispose()
+                Throw
+            End Try
             For Each p In Controls.All.OfType(Of PictureBox)
                 p.RefreshImage()
             Next
@@ -127,23 +134,37 @@ Namespace Foxtable.WinForm
                 b.Item1.Bind(b.Item2)
             Next
             AddHandler _base.FormClosing, Sub(s, e)
+                                              If _abandon Then Return
                                               Dim a As New FormEventArgs
                                               FireEvent(Nothing, "Closing", a, Nothing)
                                               e.Cancel = a.Cancel
                                           End Sub
             AddHandler _base.FormClosed, Sub()
-                                             For Each u In Unbinds
-                                                 u()
-                                             Next
-                                             Unbinds.Clear()
-                                             For Each t In _tables
-                                                 Tables.Remove(t)
-                                             Next
-                                             _tables.Clear()
-                                             _base = Nothing
-                                             FireEvent(Nothing, "AfterClose", New FormEventArgs, Nothing)
+                                             Teardown()
+                                             If Not _abandon Then FireEvent(Nothing, "AfterClose", New FormEventArgs, Nothing)
                                              DropDownBox = Nothing
                                          End Sub
+        End Sub
+
+        Private _abandon As Boolean
+
+        ''' <summary>Closes the form without its Closing/AfterClose events (the project is gone).</summary>
+        Friend Sub Abandon()
+            _abandon = True
+            Close()
+            _abandon = False
+        End Sub
+
+        Private Sub Teardown()
+            For Each u In Unbinds
+                u()
+            Next
+            Unbinds.Clear()
+            For Each t In _tables
+                Tables.Remove(t)
+            Next
+            _tables.Clear()
+            _base = Nothing
         End Sub
 
         Private Sub AddChildren(x As XElement, parent As SWF.Control, binds As List(Of Tuple(Of ControlBase, String)))
@@ -323,7 +344,7 @@ Namespace Foxtable.WinForm
         Private Sub Sync()
             If _project Is Host.ProjectXml Then Return
             For Each f In _forms.Values.ToList()
-                f.Close()
+                f.Abandon()
             Next
             _forms.Clear()
             _project = Host.ProjectXml

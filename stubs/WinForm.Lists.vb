@@ -40,9 +40,9 @@ Namespace Foxtable.WinForm
             MyBase.New(New SWF.TreeView With {.Width = 220, .Height = 300, .HideSelection = False})
             _tv = DirectCast(Base, SWF.TreeView)
             Nodes = New TreeNodes(_tv.Nodes)
-            AddHandler _tv.AfterSelect, Sub(s, e) Fire("AfterSelect", New TreeViewEventArgs With {.Node = e.Node})
-            AddHandler _tv.NodeMouseClick, Sub(s, e) Fire("NodeMouseClick", New TreeViewEventArgs With {.Node = e.Node})
-            AddHandler _tv.NodeMouseDoubleClick, Sub(s, e) Fire("NodeMouseDoubleClick", New TreeViewEventArgs With {.Node = e.Node})
+            AddHandler _tv.AfterSelect, Sub(s, e) If e.Node IsNot Nothing Then Fire("AfterSelect", New TreeViewEventArgs With {.Node = e.Node})
+            AddHandler _tv.NodeMouseClick, Sub(s, e) If e.Node IsNot Nothing Then Fire("NodeMouseClick", New TreeViewEventArgs With {.Node = e.Node})
+            AddHandler _tv.NodeMouseDoubleClick, Sub(s, e) If e.Node IsNot Nothing Then Fire("NodeMouseDoubleClick", New TreeViewEventArgs With {.Node = e.Node})
         End Sub
 
         Public ReadOnly Property Nodes As TreeNodes

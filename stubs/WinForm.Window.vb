@@ -105,6 +105,7 @@ Namespace Foxtable
         Public Shared Property Window As SWF.Form
 
         Public Shared Sub Show()
+            If Window IsNot Nothing Then Window.Close()
             Dim px = Host.ProjectXml
             Dim w As New SWF.Form With {.Text = If(CStr(Vars("rjmc")), "Receipts"), .Width = 1100, .Height = 750}
             Dim menu As New SWF.MenuStrip

@@ -4,8 +4,8 @@
 # An argument runs only the tests whose name holds it: ./test.sh FunctionTests
 set -u
 cd "$(dirname "$0")"
-export LANG=zh_CN.GBK MONO_IOMAP=all
 dotnet build Receipts.slnx -nologo -v q -clp:ErrorsOnly || exit 1
+export LANG=zh_CN.GBK MONO_IOMAP=all
 out="${FT_OUT:-bin/}"
 run() { if [ -n "${DISPLAY:-}" ]; then mono "$@"; else xvfb-run -a mono "$@"; fi; }
 rc=0

@@ -118,7 +118,7 @@ public static class TestKit
 
     public static void Equal(object expected, object actual, string what = "")
     {
-        if (!Equals(expected, actual)) throw new TestFailure(what + " expected <" + expected + "> but was <" + actual + ">");
+        if (!Equals(expected, actual)) throw new TestFailure(what + (what == "" ? "" : ": ") + "expected <" + expected + "> but was <" + actual + ">");
     }
 
     /// <summary>Called by the runner after a test passed: fails it when a dialog came unanswered or an answer was left.</summary>
@@ -135,7 +135,8 @@ public static class TestKit
         answers.Clear();
         unanswered.Clear();
         Messages.Clear();
-        foreach (var f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
+        // Disposed, not closed: a form's closing handlers (guards, messages) are no part of the test's cleanup.
+        foreach (var f in Application.OpenForms.Cast<Form>().ToArray()) f.Dispose();
         if (folder == null) return;
         Foxtable.Host.CloseProject();
         try { Directory.Delete(folder, true); } catch (IOException) { }

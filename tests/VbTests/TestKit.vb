@@ -120,7 +120,7 @@ Public Module TestKit
 
     Public Sub Equal(expected As Object, actual As Object, Optional what As String = "")
         If Not Object.Equals(expected, actual) Then
-            Throw New TestFailure(what & " expected <" & CStr(expected) & "> but was <" & CStr(actual) & ">")
+            Throw New TestFailure(what & If(what = "", "", ": ") & "expected <" & CStr(expected) & "> but was <" & CStr(actual) & ">")
         End If
     End Sub
 
@@ -136,8 +136,9 @@ Public Module TestKit
         _answers.Clear()
         _unanswered.Clear()
         Messages.Clear()
+        ' Disposed, not closed: a form's closing handlers (guards, messages) are no part of the test's cleanup.
         For Each f In Application.OpenForms.Cast(Of Form)().ToArray()
-            f.Close()
+            f.Dispose()
         Next
         If _folder IsNot Nothing Then
             Host.CloseProject()

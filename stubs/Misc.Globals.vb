@@ -69,7 +69,7 @@ Namespace Foxtable
             Try
                 System.Diagnostics.Process.Start(New System.Diagnostics.ProcessStartInfo(cmd, """" & target & """") With {.UseShellExecute = False})
             Catch ex As Exception
-                Console.WriteLine("Process: would hand " & target & " to " & cmd & " (" & ex.Message & ")")
+                Console.WriteLine("Process: would hand " & target & " to " & cmd & ", which is not available here")
             End Try
         End Sub
     End Class

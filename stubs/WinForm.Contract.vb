@@ -139,6 +139,7 @@ Namespace Foxtable.WinForm
                                               FireEvent(Nothing, "Closing", a, Nothing)
                                               e.Cancel = a.Cancel
                                           End Sub
+            AddHandler _base.Disposed, Sub() If _base IsNot Nothing Then Teardown()
             AddHandler _base.FormClosed, Sub()
                                              Teardown()
                                              If Not _abandon Then FireEvent(Nothing, "AfterClose", New FormEventArgs, Nothing)
@@ -155,6 +156,7 @@ Namespace Foxtable.WinForm
             _abandon = False
         End Sub
 
+        ''' <summary>After the form closed or was disposed: bindings, form tables and the WinForms form go.</summary>
         Private Sub Teardown()
             For Each u In Unbinds
                 u()

@@ -15,7 +15,7 @@ Namespace Foxtable
         Private _source As Table
         Private _grandTotal As Boolean
         Private _tipCell As DataGridViewCell
-        Private _lastPos As Integer = -2, _lastRow As System.Data.DataRow
+        Private _lastPos As Integer = -2, _lastRow As System.Data.DataRow, _binding As Boolean
         Private ReadOnly _colMap As New Dictionary(Of String, Col)(StringComparer.OrdinalIgnoreCase)
         Friend ReadOnly CheckedRows As New HashSet(Of System.Data.DataRow)
 
@@ -69,13 +69,14 @@ Namespace Foxtable
         ''' <summary>PositionChanged fires when the position or the row at it changes (not on edits).</summary>
         Private Sub Moved(sender As Object, e As EventArgs)
             Dim p = Position, r = If(p >= 0, RowAt(p), Nothing)
-            If p = _lastPos AndAlso r Is _lastRow Then Return
+            If (p = _lastPos AndAlso r Is _lastRow) OrElse (p < 0 AndAlso BindingSource.Count > 0) Then Return
             _lastPos = p
             _lastRow = r
-            Host.Fire(Name, "PositionChanged", New TableEventArgs(Me))
+            If Not _binding Then Host.Fire(Name, "PositionChanged", New TableEventArgs(Me))
         End Sub
 
         Private Sub Bind(view As System.Data.DataView)
+            _binding = True
             _view = view
             ApplyFilter()
             Grid.EndEdit()
@@ -90,6 +91,9 @@ Namespace Foxtable
                 BindingSource.DataSource = view
                 Grid.DataSource = BindingSource
             End If
+            _binding = False
+            _lastPos = Position
+            _lastRow = If(_lastPos >= 0, RowAt(_lastPos), Nothing)
         End Sub
 
         ''' <summary>The table's data: a project table, or what DataSource gave it.</summary>
@@ -354,8 +358,8 @@ Namespace Foxtable
         End Function
 
         ''' <summary>Raises a cell event (DoubleClick, MouseEnterCell, PrepareEdit, CellButtonClick, DrawCell...) on
-        ''' the current row's cell of column col, as the grid does; returns its arguments.</summary>
-        Public Function RaiseCellEvent(eventName As String, col As String) As RowColEventArgs
+        ''' the current row's cell of column col, as the grid does; returns its arguments (DrawCellEventArgs for DrawCell).</summary>
+        Public Function RaiseCellEvent(eventName As String, col As String) As Object
             Return CellEvent(eventName, Position, GetCol(col))
         End Function
 

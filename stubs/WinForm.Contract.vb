@@ -52,13 +52,14 @@ Namespace Foxtable.WinForm
                 _base.Activate()
                 Return
             End If
-            Build()
             Try
+                _building = True
+                Build()
                 FireEvent(Nothing, "AfterLoad", New FormEventArgs, Nothing)
             Catch
+                _building = False
                 Dim f = _base
-                Teardown()
-                f.Dispose()
+                If f IsNot Nothing Then Teardown() : f.Dispose()
                 Throw
             End Try
             For Each p In Controls.All.OfType(Of PictureBox)
@@ -92,9 +93,12 @@ Namespace Foxtable.WinForm
             If _base IsNot Nothing Then _base.Close()
         End Sub
 
-        ''' <summary>Raises an event of the form (ctl Nothing) or of one of its controls.</summary>
+        Private _building As Boolean
+
+        ''' <summary>Raises an event of the form (ctl Nothing) or of one of its controls; none while it is being built.</summary>
         Friend Sub FireEvent(ctl As String, ev As String, e As FormEventArgs, sender As Object)
             e.Form = Me
+            If _building Then Return
             Dim target = If(ctl Is Nothing, Name, Name & "/" & ctl)
             Dim m As MethodInfo = Nothing
             If _twoArg.TryGetValue(target & "|" & ev, m) Then
@@ -130,6 +134,7 @@ Namespace Foxtable.WinForm
             Dim binds As New List(Of Tuple(Of ControlBase, String))
             AddChildren(Xml, root, binds)
             Unflow(root)
+            _building = False
             For Each b In binds
                 b.Item1.Bind(b.Item2)
             Next

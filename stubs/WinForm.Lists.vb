@@ -307,7 +307,6 @@ Namespace Foxtable.WinForm
             _lv = lv
         End Sub
         Public Function Add() As ListViewColumn
-            If _lv.View <> SWF.View.Details AndAlso _lv.Columns.Count = 0 Then _lv.View = SWF.View.Details
             Return New ListViewColumn(_lv.Columns.Add("", 100))
         End Function
         Public Sub Clear()

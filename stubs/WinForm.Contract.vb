@@ -62,6 +62,7 @@ Namespace Foxtable.WinForm
                 If f IsNot Nothing Then Teardown() : f.Dispose()
                 Throw
             End Try
+            If _base Is Nothing Then Return ' AfterLoad closed it
             For Each p In Controls.All.OfType(Of PictureBox)
                 p.RefreshImage()
             Next
@@ -102,7 +103,11 @@ Namespace Foxtable.WinForm
             Dim target = If(ctl Is Nothing, Name, Name & "/" & ctl)
             Dim m As MethodInfo = Nothing
             If _twoArg.TryGetValue(target & "|" & ev, m) Then
-                m.Invoke(Nothing, {sender, EventArgs.Empty})
+                Try
+                    m.Invoke(Nothing, {sender, EventArgs.Empty}) ' a (sender, e) handler gets the WinForms control
+                Catch ex As TargetInvocationException
+                    System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+                End Try
             Else
                 Host.Fire(target, ev, e)
             End If

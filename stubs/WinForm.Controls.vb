@@ -12,17 +12,18 @@ Namespace Foxtable.WinForm
         Public Property Form As Form
         Protected Friend Base As SWF.Control
         Private _err As String = ""
-        Private _pulling As Boolean
+        Private _pulling As Boolean, _pushing As Boolean
         Private _bindTable As Table, _bindCol As String
         Friend BindingField As String
 
-        Protected Sub New(b As SWF.Control)
+        ''' <summary>b: the control; eventsFrom: the one whose events are the control's (b when Nothing).</summary>
+        Protected Sub New(b As SWF.Control, Optional eventsFrom As SWF.Control = Nothing)
             Base = b
-            Hook(b)
+            Hook(If(eventsFrom, b))
         End Sub
 
         ''' <summary>Raises the form's bound events from the WinForms control's own.</summary>
-        Protected Sub Hook(c As SWF.Control)
+        Private Sub Hook(c As SWF.Control)
             AddHandler c.Click, Sub() Fire("Click", New ControlEventArgs)
             AddHandler c.DoubleClick, Sub() PerformDoubleClick()
             AddHandler c.Enter, Sub() Fire("Enter", New ControlEventArgs)
@@ -158,7 +159,7 @@ Namespace Foxtable.WinForm
             Dim bs = _bindTable.BindingSource
             Dim cur As EventHandler = Sub() Pull()
             Dim lst As System.ComponentModel.ListChangedEventHandler =
-                Sub(s, e) If e.ListChangedType <> System.ComponentModel.ListChangedType.ItemChanged OrElse e.NewIndex = bs.Position Then Pull()
+                Sub(s, e) If Not _pushing AndAlso (e.ListChangedType <> System.ComponentModel.ListChangedType.ItemChanged OrElse e.NewIndex = bs.Position) Then Pull()
             AddHandler bs.CurrentChanged, cur
             AddHandler bs.ListChanged, lst
             Form.Unbinds.Add(Sub()
@@ -193,7 +194,14 @@ Namespace Foxtable.WinForm
             Dim v = Value
             If v IsNot Nothing Then v = Fire("Parse", New BindingEventArgs With {.Value = v}).Value
             Dim w = DataRow.Wrap(r)
-            w(_bindCol) = If(v Is Nothing OrElse (TypeOf v Is String AndAlso v = ""), DBNull.Value, v)
+            _pushing = True
+            Try
+                w(_bindCol) = If(v Is Nothing OrElse (TypeOf v Is String AndAlso v = ""), DBNull.Value, v)
+            Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is ArgumentException
+                Return ' not (yet) a value of the column: the row keeps its value
+            Finally
+                _pushing = False
+            End Try
             If w.Locked Then Pull()
         End Sub
     End Class
@@ -368,15 +376,19 @@ Namespace Foxtable.WinForm
     ''' <summary>A box with a button that opens a form (DropForm) as its drop-down; that form's DropDownBox is this.</summary>
     Public Class DropDownBox
         Inherits ControlBase
-        Private ReadOnly _tb As New SWF.TextBox With {.Width = 130}
+        Private ReadOnly _tb As SWF.TextBox
         Public Property DropForm As String
 
         Public Sub New()
-            MyBase.New(New SWF.FlowLayoutPanel With {.AutoSize = True, .WrapContents = False, .Margin = New SWF.Padding(0)})
+            Me.New(New SWF.TextBox With {.Width = 130})
+        End Sub
+
+        Private Sub New(tb As SWF.TextBox)
+            MyBase.New(New SWF.FlowLayoutPanel With {.AutoSize = True, .WrapContents = False, .Margin = New SWF.Padding(0)}, tb)
+            _tb = tb
             Dim b As New SWF.Button With {.Text = "...", .Width = 26}
             Base.Controls.Add(_tb)
             Base.Controls.Add(b)
-            Hook(_tb)
             AddHandler _tb.TextChanged, Sub() Changed("TextChanged", "ValueChanged")
             AddHandler b.Click, Sub() OpenDropDown()
         End Sub

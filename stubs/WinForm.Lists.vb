@@ -61,6 +61,7 @@ Namespace Foxtable.WinForm
             Dim col = _tv.Nodes, n As SWF.TreeNode = Nothing
             For Each k In path.Split("\"c)
                 n = col(k)
+                If n Is Nothing Then Throw New ArgumentException("TreeView has no node " & path)
                 col = n.Nodes
             Next
             _tv.SelectedNode = n

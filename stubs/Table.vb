@@ -42,7 +42,7 @@ Namespace Foxtable
                 _parentCol = rel.ParentColumns(0).ColumnName
                 _childCol = rel.ChildColumns(0).ColumnName
                 AddHandler _parent.BindingSource.CurrentChanged, AddressOf RefreshKey
-                AddHandler _parent.BindingSource.CurrentItemChanged, AddressOf RefreshKey
+                AddHandler _parent.BindingSource.ListChanged, AddressOf RefreshKey
                 RefreshKey(Nothing, Nothing)
                 Bind(New System.Data.DataView(_data.BaseTable))
             Else
@@ -204,6 +204,7 @@ Namespace Foxtable
         Public Function AddNew(Optional count As Integer = 1) As Row
             If _source IsNot Nothing Then Return _source.AddNew(count)
             Grid.EndEdit()
+            If _parent IsNot Nothing Then RefreshKey(Nothing, Nothing)
             Dim last As DataRow = Nothing
             For i = 1 To count
                 Dim key = If(_parent Is Nothing, Nothing, ParentKey())

@@ -342,8 +342,8 @@ Namespace Foxtable.WinForm
                 Sync()
                 Dim f As Form = Nothing
                 If Not _forms.TryGetValue(name, f) Then
-                    Dim file = IO.Path.Combine(ProjectPath, "forms", name & ".xml")
-                    If Not IO.File.Exists(file) Then Throw New ArgumentException("no form " & name)
+                    Dim file = FormFiles().FirstOrDefault(Function(p) String.Equals(IO.Path.GetFileNameWithoutExtension(p), name, StringComparison.OrdinalIgnoreCase))
+                    If file Is Nothing Then Throw New ArgumentException("no form " & name)
                     Dim x = XElement.Load(file)
                     f = New Form With {.Name = If(CStr(x.Attribute("Name")), name), .Xml = x, .Text = CStr(x.Attribute("Text"))}
                     _forms(name) = f
@@ -362,10 +362,13 @@ Namespace Foxtable.WinForm
             _project = Host.ProjectXml
         End Sub
 
-        Public Function GetEnumerator() As IEnumerator(Of Form)
+        Private Shared Function FormFiles() As String()
             Dim dir = IO.Path.Combine(ProjectPath, "forms")
-            Dim names = If(IO.Directory.Exists(dir), IO.Directory.GetFiles(dir, "*.xml").Select(Function(p) IO.Path.GetFileNameWithoutExtension(p)), Enumerable.Empty(Of String))
-            Return names.Select(Function(n) Item(n)).ToList().GetEnumerator()
+            Return If(IO.Directory.Exists(dir), IO.Directory.GetFiles(dir, "*.xml"), New String() {})
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator(Of Form)
+            Return FormFiles().Select(Function(p) Item(IO.Path.GetFileNameWithoutExtension(p))).ToList().GetEnumerator()
         End Function
     End Class
 End Namespace

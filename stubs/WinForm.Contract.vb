@@ -131,11 +131,10 @@ Namespace Foxtable.WinForm
             For Each a In Xml.Attributes()
                 If HandlerRef.IsMatch(a.Value) Then
                     Bind(Nothing, a.Name.LocalName, a.Value)
-                ElseIf a.Name.LocalName <> "Name" Then
+                ElseIf a.Name.LocalName <> "Name" AndAlso a.Name.LocalName <> "Text" Then
                     SetProp({_base}, a)
                 End If
             Next
-            _text = _base.Text
             Dim binds As New List(Of Tuple(Of ControlBase, String))
             AddChildren(Xml, root, binds)
             Unflow(root)

@@ -283,13 +283,21 @@ Namespace Foxtable
             End If
         End Sub
 
-        ''' <summary>Gives the cell of row/col a tool tip (the grid shows it while the mouse is on the cell).</summary>
+        ''' <summary>Gives the cell of row/col a tool tip (the grid shows it while the mouse is on the cell) until
+        ''' HideToolTip or, when duration &gt; 0, for duration ms.</summary>
         Public Sub ShowToolTip(text As String, r As Row, c As Col, Optional duration As Integer = -1)
             HideToolTip()
             Dim ci = ColumnIndex(c.Name), ri = IndexOf(r.BaseRow)
             If ci < 0 OrElse ri < 0 OrElse ri >= Grid.RowCount Then Return
             _tipCell = Grid(ci, ri)
             _tipCell.ToolTipText = text
+            If duration <= 0 Then Return
+            Dim cell = _tipCell, tm As New Timer With {.Interval = duration}
+            AddHandler tm.Tick, Sub()
+                                    tm.Dispose()
+                                    If _tipCell Is cell Then HideToolTip()
+                                End Sub
+            tm.Start()
         End Sub
 
         Public Sub HideToolTip()

@@ -79,10 +79,12 @@ Namespace Foxtable
     End Class
 
     Public Class ProjectCommands
-        ''' <summary>Closes the project and ends the application; `force`: without asking (this stand-in never asks).</summary>
+        ''' <summary>Closes the project and, when the main window runs, ends the application (without a main window, as
+        ''' under tests, a pending quit would cancel the next dialog); `force`: without asking (this stand-in never asks).</summary>
         Public Sub [Exit](Optional force As Boolean = False)
+            Dim running = MainWindow.Window IsNot Nothing AndAlso MainWindow.Window.Visible
             Host.CloseProject()
-            Application.Exit()
+            If running Then Application.Exit()
         End Sub
 
         ''' <summary>The vendor's update server is not here: says so.</summary>

@@ -67,7 +67,7 @@ Public Class StockTests
         StockIn("300", "302")
         StockIn("400", "401")
         Dim f = Open("票据入库列表")
-        Dim t = Tables("pjlyjl")
+        Dim t = Tables("票据入库列表_Table1")
         t.Position = t.FindRow(DataTables("pjlyjl").Find("起始号 = '400'"))
         Tables("pjlyjl.pjrk").Current("已开否") = True
         Answer(DialogResult.OK)
@@ -87,8 +87,10 @@ Public Class StockTests
         OpenProject()
         StockIn("500", "501")
         Open("票据入库列表")
-        Dim pjrk = Tables("pjlyjl.pjrk")
-        Dim menu = OO_00oOO.ContextMenus("modify")
+        Dim pjrk = Tables("票据入库列表_Table2")
+        Dim menu = pjrk.ShowContextMenu(New Drawing.Point(5, 5))
+        Check(menu Is OO_00oOO.ContextMenus("modify"), "a user's menu")
+        menu.Close()
         Answer(DialogResult.Yes)
         menu.Items(0).PerformClick()
         Dim r = pjrk.Current

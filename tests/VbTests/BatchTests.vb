@@ -100,7 +100,9 @@ Public Class BatchTests
 
     <Test> Public Sub E4_PrintPositions()
         OpenProject()
+        DataTables("fssr1").AddNew()("日期") = #3/15/2025#
         Forms("fssr_DY").Open()
+        Equal("2025-3-15", R.Ctl("fssr_DY", "nian").Text & "-" & R.Ctl("fssr_DY", "yue").Text & "-" & R.Ctl("fssr_DY", "ri").Text)
         Equal("30", R.Ctl("fssr_DY", "0101X").Value)
         Check(R.Ctl("fssr_DY", "chb0120").Checked AndAlso Not R.Ctl("fssr_DY", "chb0120").Enabled, "chb0120 forced")
         R.Ctl("fssr_DY", "0113Y").Value = "50"

@@ -21,6 +21,9 @@ public static class TestKit
     static readonly Queue<object> answers = new Queue<object>();
     static readonly List<string> unanswered = new List<string>();
     static string folder;
+    static Form current;
+    static DateTime since;
+    static object answer;
     static Timer timer;
 
     /// <summary>The text of every dialog shown in this test (message, or title and labels), in order.</summary>
@@ -55,8 +58,7 @@ public static class TestKit
     }
 
     /// <summary>
-    /// Queues answers for the next dialogs, one each, in order: a DialogResult closes the dialog with it (a file
-    /// dialog: Cancel); a string is typed into an InputValue box (then OK) or chosen as a file dialog's file name;
+    /// Queues answers for the next dialogs, one each, in order: a DialogResult closes the dialog with it; a string is typed into an InputValue box (then OK) or chosen as a file dialog's file name;
     /// an Action&lt;Form&gt; is called with the open modal form. A dialog with no answer queued is closed with Cancel
     /// and fails the test.
     /// </summary>
@@ -76,28 +78,53 @@ public static class TestKit
         timer.Start();
     }
 
+    // A dialog is answered once it has been shown for 0.2 s (its own setup done), and again with the same answer when
+    // it is still open a second later; it counts as new again once it hides.
     static void Tick(object sender, EventArgs e)
     {
         var dialog = Application.OpenForms.Cast<Form>().LastOrDefault(f => f.Modal && f.Visible);
         if (dialog == null) return;
-        var owner = dialog.GetType().GetField("owner", Flags)?.GetValue(dialog) as FileDialog;
-        var text = dialog.GetType().GetField("msgbox_text", Flags)?.GetValue(dialog) as string
-            ?? string.Join(" ", new[] { dialog.Text }.Concat(All(dialog).OfType<Label>().Select(l => l.Text)));
-        Messages.Add(text);
-        if (answers.Count == 0)
+        if (dialog != current)
         {
-            unanswered.Add(text);
-            dialog.DialogResult = DialogResult.Cancel;
+            if (current != null) current.VisibleChanged -= Hidden;
+            current = dialog;
+            since = DateTime.Now;
+            answer = null;
+            dialog.VisibleChanged += Hidden;
             return;
         }
-        var answer = answers.Dequeue();
+        var age = (DateTime.Now - since).TotalMilliseconds;
+        if (answer == null && age >= 200)
+        {
+            var text = dialog.GetType().GetField("msgbox_text", Flags)?.GetValue(dialog) as string
+                ?? string.Join(" ", new[] { dialog.Text }.Concat(All(dialog).OfType<Label>().Select(l => l.Text)));
+            Messages.Add(text);
+            if (answers.Count == 0) unanswered.Add(text);
+            answer = answers.Count == 0 ? DialogResult.Cancel : answers.Dequeue();
+        }
+        else if (answer == null || age < 1000 || answer is Action<Form>) return;
+        since = DateTime.Now;
+        // Applied after this tick: an answer that opens another dialog must not block the timer.
+        var a = answer;
+        dialog.BeginInvoke(new Action(() => Apply(dialog, a)));
+    }
+
+    static void Hidden(object sender, EventArgs e)
+    {
+        if (sender == current && !current.Visible) current = null;
+    }
+
+    static void Apply(Form dialog, object answer)
+    {
+        var owner = dialog.GetType().GetField("owner", Flags)?.GetValue(dialog) as FileDialog;
         if (answer is Action<Form> act) act(dialog);
         else if (owner != null && answer is string name)
         {
-            ((Control)typeof(FileDialog).GetField("fileNameComboBox", Flags).GetValue(owner)).Text = name;
-            ((Button)typeof(FileDialog).GetField("openSaveButton", Flags).GetValue(owner)).PerformClick();
+            // Mono's file dialog: its own closing would turn the result into Cancel unless told the file was chosen.
+            owner.FileName = name;
+            typeof(FileDialog).GetField("disable_form_closed_event", Flags).SetValue(owner, true);
+            dialog.DialogResult = DialogResult.OK;
         }
-        else if (owner != null) ((Button)typeof(FileDialog).GetField("cancelButton", Flags).GetValue(owner)).PerformClick();
         else if (answer is string s)
         {
             var box = All(dialog).FirstOrDefault(c => c is TextBoxBase || c is ComboBox);
@@ -135,6 +162,7 @@ public static class TestKit
         answers.Clear();
         unanswered.Clear();
         Messages.Clear();
+        current = null;
         // Disposed, not closed: a form's closing handlers (guards, messages) are no part of the test's cleanup.
         foreach (var f in Application.OpenForms.Cast<Form>().ToArray()) f.Dispose();
         if (folder == null) return;

@@ -20,6 +20,7 @@ Public Module TestKit
     Private ReadOnly _answers As New Queue(Of Object)
     Private ReadOnly _unanswered As New List(Of String)
     Private _folder As String
+    Private _dialog As Form, _since As Date, _answer As Object
     Private WithEvents _timer As Timer
 
     ''' <summary>The text of every dialog shown in this test (message, or title and labels), in order.</summary>
@@ -63,8 +64,7 @@ Public Module TestKit
     End Sub
 
     ''' <summary>
-    ''' Queues answers for the next dialogs, one each, in order: a DialogResult closes the dialog with it (a file
-    ''' dialog: Cancel); a String is typed into an InputValue box (then OK) or chosen as a file dialog's file name;
+    ''' Queues answers for the next dialogs, one each, in order: a DialogResult closes the dialog with it; a String is typed into an InputValue box (then OK) or chosen as a file dialog's file name;
     ''' an Action(Of Form) is called with the open modal form. A dialog with no answer queued is closed with Cancel
     ''' and fails the test.
     ''' </summary>
@@ -80,26 +80,48 @@ Public Module TestKit
         _timer.Start()
     End Sub
 
+    ' A dialog is answered once it has been shown for 0.2 s (its own setup done), and again with the same answer when
+    ' it is still open a second later; it counts as new again once it hides.
     Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
         Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible)
         If dialog Is Nothing Then Return
-        Dim owner = TryCast(dialog.GetType().GetField("owner", Flags)?.GetValue(dialog), FileDialog)
-        Dim text = dialog.GetType().GetField("msgbox_text", Flags)?.GetValue(dialog)
-        If text Is Nothing Then text = String.Join(" ", {dialog.Text}.Concat(All(dialog).OfType(Of Label)().Select(Function(l) l.Text)))
-        Messages.Add(CStr(text))
-        If _answers.Count = 0 Then
-            _unanswered.Add(CStr(text))
-            dialog.DialogResult = DialogResult.Cancel
+        If dialog IsNot _dialog Then
+            If _dialog IsNot Nothing Then RemoveHandler _dialog.VisibleChanged, AddressOf Hidden
+            _dialog = dialog
+            _since = Date.Now
+            _answer = Nothing
+            AddHandler dialog.VisibleChanged, AddressOf Hidden
             Return
         End If
-        Dim answer = _answers.Dequeue()
+        Dim age = (Date.Now - _since).TotalMilliseconds
+        If _answer Is Nothing AndAlso age >= 200 Then
+            Dim text = dialog.GetType().GetField("msgbox_text", Flags)?.GetValue(dialog)
+            If text Is Nothing Then text = String.Join(" ", {dialog.Text}.Concat(All(dialog).OfType(Of Label)().Select(Function(l) l.Text)))
+            Messages.Add(CStr(text))
+            If _answers.Count = 0 Then _unanswered.Add(CStr(text))
+            _answer = If(_answers.Count = 0, DialogResult.Cancel, _answers.Dequeue())
+        ElseIf _answer Is Nothing OrElse age < 1000 OrElse TypeOf _answer Is Action(Of Form) Then
+            Return
+        End If
+        _since = Date.Now
+        ' Applied after this tick: an answer that opens another dialog must not block the timer.
+        Dim answer = _answer
+        dialog.BeginInvoke(New Action(Sub() Apply(dialog, answer)))
+    End Sub
+
+    Private Sub Hidden(sender As Object, e As EventArgs)
+        If sender Is _dialog AndAlso Not _dialog.Visible Then _dialog = Nothing
+    End Sub
+
+    Private Sub Apply(dialog As Form, answer As Object)
+        Dim owner = TryCast(dialog.GetType().GetField("owner", Flags)?.GetValue(dialog), FileDialog)
         If TypeOf answer Is Action(Of Form) Then
             CType(answer, Action(Of Form))(dialog)
         ElseIf owner IsNot Nothing AndAlso TypeOf answer Is String Then
-            CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(owner), Control).Text = CStr(answer)
-            CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(owner), Button).PerformClick()
-        ElseIf owner IsNot Nothing Then
-            CType(GetType(FileDialog).GetField("cancelButton", Flags).GetValue(owner), Button).PerformClick()
+            ' Mono's file dialog: its own closing would turn the result into Cancel unless told the file was chosen.
+            owner.FileName = CStr(answer)
+            GetType(FileDialog).GetField("disable_form_closed_event", Flags).SetValue(owner, True)
+            dialog.DialogResult = DialogResult.OK
         ElseIf TypeOf answer Is String Then
             Dim box = All(dialog).FirstOrDefault(Function(c) TypeOf c Is TextBoxBase OrElse TypeOf c Is ComboBox)
             If box IsNot Nothing Then box.Text = CStr(answer)
@@ -136,6 +158,7 @@ Public Module TestKit
         _answers.Clear()
         _unanswered.Clear()
         Messages.Clear()
+        _dialog = Nothing
         ' Disposed, not closed: a form's closing handlers (guards, messages) are no part of the test's cleanup.
         For Each f In Application.OpenForms.Cast(Of Form)().ToArray()
             f.Dispose()

@@ -22,10 +22,14 @@ Public Class BatchTests
         Equal("王五(一级-2班),赵六(一级-3班),", R.Ctl("录入_批量", "TextBox1").Value, "payers of group 一级")
         Equal("本次批量生成的票据数为:2张", R.Ctl("录入_批量", "TextBox2").Text)
         R.Click("录入_批量", "xzpjh")
-        For Each i As ListViewItem In CType(R.Ctl("录入_批量_select_pjh", "ListView1").BaseControl, ListView).Items
-            i.Selected = True
+        For k = 1 To 2
+            For Each i As ListViewItem In CType(R.Ctl("录入_批量_select_pjh", "ListView1").BaseControl, ListView).Items
+                i.Selected = True
+            Next
+            R.Click("录入_批量_select_pjh", "yx")
+            If k = 1 Then R.Click("录入_批量_select_pjh", "qbzx")
         Next
-        R.Click("录入_批量_select_pjh", "yx")
+        Equal(2, R.Ctl("录入_批量_select_pjh", "ListView2").Rows.Count, "chosen, after all went back once")
         Answer(DialogResult.OK)
         R.Click("录入_批量_select_pjh", "qd")
         Equal("0005,0006,", R.Ctl("录入_批量", "TextBox3").Value, "numbers")

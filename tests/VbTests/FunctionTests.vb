@@ -1,6 +1,7 @@
 ' Tests of part 004's shared functions (jobs I1 to I6), called as the project's expressions call them.
 Public Class FunctionTests
     <Test> Public Sub I1_ChineseMoneyAndNumbers()
+        OpenProject()
         Equal("壹仟贰佰叁拾肆元伍角", CUMoney("1234.50"))
         Equal("壹万零伍", CUNumber("10005"))
         Equal("零伍", CCNumber("5"))
@@ -9,6 +10,9 @@ Public Class FunctionTests
         Equal("二零一六", CLNUM(2016))
         Equal("1"c, GetDigit("123.45", 2))
         Equal("￥"c, GetDigit("123.45", 3))
+        ' The module loaded with its ImageList (19 images from the project's images).
+        Dim images = CType(Reflection.Assembly.Load("Part004").GetType("UserCode").GetField("ImageList").GetValue(Nothing), ImageList)
+        Equal(19, images.Images.Count)
     End Sub
 
     <Test> Public Sub I2_ChineseDates()

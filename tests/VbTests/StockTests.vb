@@ -96,6 +96,7 @@ Public Class StockTests
         Dim r = pjrk.Current
         Check(r("作废") = True AndAlso r("作废日期") = Date.Today, "voided today")
         Check(CStr(r("备注说明")).Contains("本张票据人为作废"), "void note")
+        Equal("作废", CType(pjrk.RaiseCellEvent("DrawCell", "票据号"), DrawCellEventArgs).Style, "void style")
         Answer(DialogResult.Yes)
         menu.Items(1).PerformClick()
         Check(r("作废") = False AndAlso r.IsNull("作废日期"), "restored")

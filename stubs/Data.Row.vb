@@ -48,7 +48,7 @@ Namespace Foxtable
             End Get
         End Property
 
-        ''' <summary>A column's value; setting it is refused while the row is Locked.</summary>
+        ''' <summary>A column's value; the code may set it on a locked row (the lock stops the user's edits).</summary>
         Default Public Property Item(col As String) As Object
             Get
                 Return FromDb(BaseRow(col, Version()))
@@ -69,7 +69,6 @@ Namespace Foxtable
 
         Private Sub SetValue(c As System.Data.DataColumn, value As Object, name As String)
             If c Is Nothing Then Throw New ArgumentException("列不存在: " & name)
-            If _locked Then Return
             Dim v = ToColumn(c, value)
             If Object.Equals(BaseRow(c), v) Then Return
             BaseRow(c) = v
@@ -81,7 +80,7 @@ Namespace Foxtable
             End Get
         End Property
 
-        ''' <summary>A locked row refuses edits and deletion; the lock is saved with the row.</summary>
+        ''' <summary>A locked row refuses the user's edits and deletion; the lock is saved with the row.</summary>
         Public Property Locked As Boolean
             Get
                 Return _locked

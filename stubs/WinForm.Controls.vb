@@ -194,6 +194,7 @@ Namespace Foxtable.WinForm
             Dim v = Value
             If v IsNot Nothing Then v = Fire("Parse", New BindingEventArgs With {.Value = v}).Value
             Dim w = DataRow.Wrap(r)
+            If w.Locked Then Pull() : Return
             _pushing = True
             Try
                 w(_bindCol) = If(v Is Nothing OrElse (TypeOf v Is String AndAlso v = ""), DBNull.Value, v)
@@ -202,7 +203,6 @@ Namespace Foxtable.WinForm
             Finally
                 _pushing = False
             End Try
-            If w.Locked Then Pull()
         End Sub
     End Class
 

@@ -82,9 +82,9 @@ Partial Public Module UserCode
 
             ' Lock, flag, date and save run together only after a Yes; the approval date is
             ' today's date.
+            dr.Locked = True
             dr.Item("审核") = True
             dr.Item("审核日期") = Date.Today
-            dr.Locked = True
             dr.Save()
         End If
 

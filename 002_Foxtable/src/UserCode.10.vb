@@ -169,7 +169,7 @@ Partial Public Module UserCode
             dr.ImageKey = "img"
         Next
         For Each dr2 In View2.Rows
-            View2.Columns.Clear()
+            View2.Rows.Clear()
         Next
         e.Form.Controls("Label4").Visible = 1
         e.Form.Controls("Label4").text = "已选择" & View2.Rows.Count & "张>>"

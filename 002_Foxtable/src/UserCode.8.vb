@@ -116,7 +116,7 @@ Partial Public Module UserCode
             ' This makes one Find per number, so up to 1000 lookups. The first number already
             ' stocked stops the whole batch before any row is added.
             For i As Decimal = si To ei
-                Dim x As Foxtable.DataRow = Foxtable.DataTables("pjrk").Find("票据号='" & i & "'")
+                Dim x As Foxtable.DataRow = Foxtable.DataTables("pjrk").Find("票据号='" & CStr(i).PadLeft(Len(start_textbox.Value), "0") & "'")
                 If x IsNot Nothing Then
                     MessageBox.Show("系统中已经存在编号为:" & i & "的票据号,请勿重复入库!", Foxtable.Vars.Var("rjmc"), MessageBoxButtons.Ok, MessageBoxIcon.Exclamation)
                     Exit Sub

@@ -25,7 +25,8 @@ CREATE TABLE pjrk (_Identifier INTEGER PRIMARY KEY AUTOINCREMENT, 内码 INTEGER
   开具单位 TEXT, 开票日期 DATETIME, 金额 REAL, 作废 BOOLEAN DEFAULT 0, 作废日期 DATETIME, 备注说明 TEXT);
 CREATE TABLE pjlx (_Identifier INTEGER PRIMARY KEY AUTOINCREMENT, 票据代码 TEXT, 票据名称 TEXT);
 -- Receipt templates (header, lines), related on 模板编号.
-CREATE TABLE fsmb1 (_Identifier INTEGER PRIMARY KEY AUTOINCREMENT, 模板编号 INTEGER, 模板名称 TEXT, 默认 BOOLEAN DEFAULT 0);
+CREATE TABLE fsmb1 (_Identifier INTEGER PRIMARY KEY AUTOINCREMENT, 模板编号 INTEGER, 模板名称 TEXT, 默认 BOOLEAN DEFAULT 0,
+  _Locked BOOLEAN DEFAULT 0);
 CREATE TABLE fsmb2 (_Identifier INTEGER PRIMARY KEY AUTOINCREMENT, 模板编号 INTEGER, 项目编码 TEXT, 项目名称 TEXT,
   单位 TEXT, 标准 TEXT);
 -- Lists: units (dwzd), measure units, fee items, receipt abstracts, payers, agents, entry defaults (lrcz: 临时列名
@@ -96,7 +97,7 @@ INSERT INTO 软件功能 (分组, 功能, 打开窗口, sort) VALUES
  ('系统设置', '打印参数设置', '打印参数设置', 5), ('系统设置', '收据打印模板设置', '', 6),
  ('系统设置', '软件注册', '软件注册', 7);
 -- The default receipt template (fsmbzj = 'Y' takes its lines) and the lists' first entries.
-INSERT INTO fsmb1 (模板编号, 模板名称, 默认) VALUES (1, '默认模板', -1);
+INSERT INTO fsmb1 (模板编号, 模板名称, 默认, _Locked) VALUES (1, '默认模板', -1, -1);
 INSERT INTO fsmb2 (模板编号, 项目编码, 项目名称, 单位, 标准) VALUES (1, '001', '资料费', '份', '10 元/份');
 INSERT INTO pjlx (票据代码, 票据名称) VALUES ('01', '非税收入票据'), ('02', '资金往来结算票据');
 INSERT INTO jldw (计量单位) VALUES ('份'), ('人'), ('次'), ('件');

@@ -361,7 +361,7 @@ Namespace Foxtable.WinForm
             _project = Host.ProjectXml
         End Sub
 
-        Private Shared Function FormFiles() As String()
+        Friend Shared Function FormFiles() As String()
             Dim dir = IO.Path.Combine(ProjectPath, "forms")
             Return If(IO.Directory.Exists(dir), IO.Directory.GetFiles(dir, "*.xml"), New String() {})
         End Function

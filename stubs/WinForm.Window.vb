@@ -100,7 +100,7 @@ Namespace Foxtable
         End Function
     End Module
 
-    ''' <summary>The main window: the ribbon's commands in a menu, a page per main table, the main form.</summary>
+    ''' <summary>The main window: the ribbon's commands and the project's forms in menus, a page per main table, the main form.</summary>
     Public NotInheritable Class MainWindow
         Public Shared Property Window As SWF.Form
 
@@ -115,6 +115,12 @@ Namespace Foxtable
                 cmds.DropDownItems.Add(t, Nothing, Sub() Host.Invoke(h, New RibbonButtonEventArgs With {.Text = t}))
             Next
             menu.Items.Add(cmds)
+            Dim formMenu As New SWF.ToolStripMenuItem("窗口")
+            For Each f In WinForm.FormCollection.FormFiles()
+                Dim n = IO.Path.GetFileNameWithoutExtension(f)
+                formMenu.DropDownItems.Add(n, Nothing, Sub() Forms(n).Open())
+            Next
+            menu.Items.Add(formMenu)
             Dim tabs As New SWF.TabControl With {.Dock = SWF.DockStyle.Fill}
             For Each t In px.Elements("Table").Where(Function(x) CStr(x.Attribute("Main")) = "true")
                 Dim page As New SWF.TabPage(t.@Name) With {.Name = t.@Name}

@@ -55,9 +55,9 @@ Public Class StockTests
         Answer(DialogResult.OK)
         Click(f, "Button1")
         Equal("入库数量请不要超过1000张!", LastMessage)
-        StockIn("200", "201")
+        StockIn("0200", "0201")
         Dim n = DataTables("pjrk").DataRows.Count
-        StockIn("201", "203")
+        StockIn("0201", "0203")
         Equal("系统中已经存在编号为:201的票据号,请勿重复入库!", LastMessage)
         Equal(n, DataTables("pjrk").DataRows.Count, "nothing stocked")
     End Sub

@@ -1,4 +1,4 @@
-' Stand-in for the host's data layer (owner: the data area). Contract members that the other areas use.
+' Stand-in for the host's data layer. Contract members that the other areas use.
 Namespace Foxtable
     Partial Public Class DataTable
         ''' <summary>The System.Data.DataTable that holds the rows.</summary>

@@ -1,4 +1,4 @@
-' Stand-in for the form designer's list binding (forms-A; used by 录入_批量_select_skr, whose handlers read the list but
+' Stand-in for the form designer's list binding (used by 录入_批量_select_skr, whose handlers read the list but
 ' never fill it): a ListView whose rows are a table's rows, narrowed to the node chosen in a tree built from that table.
 Imports SWF = System.Windows.Forms
 

@@ -89,7 +89,7 @@ Namespace Foxtable
 
         ''' <summary>The vendor's update server is not here: says so.</summary>
         Public Sub Update()
-            MessageBox.Show("无法连接到更新服务器,当前已是可用的最新版本。", "更新", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("更新服务器不在此处(厂商的更新服务器的替身),本程序未更新。", "更新", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Sub
 
         ''' <summary>The host's template designer is not here: says where the templates are.</summary>

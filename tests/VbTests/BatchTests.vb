@@ -15,6 +15,7 @@ Public Class BatchTests
         Payer("一级", "3班", "赵六")
         Payer("二级", "1班", "孙七")
         Forms("录入_批量").Open()
+        Equal(",", R.Ctl("录入_批量", "TextBox1").RaiseKeyPress("，"), "only commas")
         R.Click("录入_批量", "xzjkr")
         R.Click("录入_批量_select_skr", "qx")
         Answer(DialogResult.OK)

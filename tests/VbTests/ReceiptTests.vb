@@ -115,6 +115,8 @@ Public Class ReceiptTests
         Tables("fssr1.fssr2").Current("标准") = "9x"
         Check(LastMessage.StartsWith("66标准字段格式不正确"), "标准 refused")
         Equal("", CStr(Tables("fssr1.fssr2").Current("标准")), "标准 cleared")
+        Tables("录入_Table1").RaiseCellEvent("MouseEnterCell", "标准")
+        Check(Tables("录入_Table1").Grid.Rows(0).Cells("标准").ToolTipText.StartsWith("此标准格式"), "tooltip on 标准")
         Dim x = DataTables("sfxm").AddNew()
         x("项目编码") = "002" : x("项目名称") = "证书费" : x("单位") = "本" : x("标准") = "20"
         Tables("录入_Table1").RaiseCellEvent("CellButtonClick", "项目编码")
@@ -259,7 +261,8 @@ Public Class ReceiptTests
         Check(Not Forms("录入_模板选择").Opened, "chooser closed")
         Equal("资料费", Tables("fssr1.fssr2").Current("项目名称"), "template line copied")
         Discard()
-        Forms("模板选择").Open()
+        Forms("模板设置").Open()
+        Click("模板设置", "Button4")
         Ctl("模板选择", "TreeView1").ClickNode("1\默认模板")
         Check(Not Forms("模板选择").Opened, "模板选择 closed")
         Equal("默认模板", Tables("fsmb1").Current("模板名称"))

@@ -30,8 +30,10 @@ Public Class StartTests
         Equal("宇恒非税票据管理系统", Vars("rjmc"), "Vars rjmc")
         AddReceipt("0000001", Date.Today, 50)
         AddReceipt("0000002", Date.Today.AddMonths(-1), 70)
+        DataTables("dwzd").AddNew()("单位名称") = "某单位"
         Host.CloseProject()
         Host.OpenProject(folder, False)
+        Equal(1, DataTables("dwzd").DataRows.Count, "closing saved the unsaved row")
         Dim dr = DataTables("tjxx").Find("name='fs_total_d'")
         Equal(1, CInt(dr("sl")), "receipts today")
         Equal(50.0, CDbl(dr("je")), "amount today")

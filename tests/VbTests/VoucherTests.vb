@@ -22,6 +22,13 @@ Public Class VoucherTests
         Dim no = R.Ctl("ZJWL_录入", "ComboBox2")
         no.OpenDropDown()
         Equal("1001|1002", no.ComboList)
+        Dim f = DataTables("fssr1").AddNew()
+        f("编号") = "1009"
+        DataTables("fssr1").Save()
+        Answer(DialogResult.OK)
+        no.Value = "1009"
+        Equal("您选择的票据号已经开具或者作废,请重新选择!", LastMessage)
+        Equal(Nothing, no.Value, "used number cleared")
         no.Value = "1001"
         Tables("zjwl1.zjwl2").Current("收款项目") = "押金"
         Tables("zjwl1.zjwl2").Current("金额") = 100

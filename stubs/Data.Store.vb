@@ -311,12 +311,6 @@ Namespace Foxtable
             End Using
         End Function
 
-        Public Function ExecuteNonQuery() As Integer
-            Using cmd = Build()
-                Return cmd.ExecuteNonQuery()
-            End Using
-        End Function
-
         ''' <summary>Runs a query and returns its rows as a DataTable; withRowState keeps the rows Added (unsaved) instead of Unchanged.</summary>
         Public Function ExecuteReader(Optional withRowState As Boolean = False) As DataTable
             Dim t As New System.Data.DataTable("SQLCommand")

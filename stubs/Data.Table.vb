@@ -15,10 +15,6 @@ Namespace Foxtable
             End Get
         End Property
 
-        Public Function Contains(name As String) As Boolean
-            Return _tables.ContainsKey(name)
-        End Function
-
         ''' <summary>Writes the changes of every project table to the database.</summary>
         Public Sub Save()
             For Each t In _tables.Values
@@ -91,18 +87,12 @@ Namespace Foxtable
         Private Sub OnColumnChanging(sender As Object, e As System.Data.DataColumnChangeEventArgs)
             If Quiet OrElse e.Row Is _adding Then Return
             _old = DataRow.FromDb(e.Row(e.Column))
-            Dim a As New DataColEventArgs(Me, DataRow.Wrap(e.Row), New DataCol(e.Column), _old, DataRow.FromDb(e.ProposedValue))
-            Host.Fire(Name, "DataColChanging", a)
-            If a.Cancel Then
-                e.ProposedValue = e.Row(e.Column)
-            Else
-                e.ProposedValue = DataRow.ToColumn(e.Column, a.NewValue)
-            End If
+            Host.Fire(Name, "DataColChanging", New DataColEventArgs(Me, DataRow.Wrap(e.Row), New DataCol(e.Column), _old))
         End Sub
 
         Private Sub OnColumnChanged(sender As Object, e As System.Data.DataColumnChangeEventArgs)
             If Quiet OrElse e.Row Is _adding Then Return
-            Host.Fire(Name, "DataColChanged", New DataColEventArgs(Me, DataRow.Wrap(e.Row), New DataCol(e.Column), _old, DataRow.FromDb(e.Row(e.Column))))
+            Host.Fire(Name, "DataColChanged", New DataColEventArgs(Me, DataRow.Wrap(e.Row), New DataCol(e.Column), _old))
         End Sub
 
         ''' <summary>The rows that are not deleted, in table order.</summary>
@@ -200,27 +190,6 @@ Namespace Foxtable
             _redraw -= 1
             If _redraw = 0 Then BaseTable.EndLoadData()
         End Sub
-
-        ''' <summary>A separate copy of the rows under another name (a form's own table; computed columns become plain); it saves to the same source.</summary>
-        Public Function Copy(name As String) As DataTable
-            Dim b As New System.Data.DataTable(name)
-            For Each c As System.Data.DataColumn In BaseTable.Columns
-                Dim k = b.Columns.Add(c.ColumnName, c.DataType)
-                k.DefaultValue = c.DefaultValue
-                k.AutoIncrement = c.AutoIncrement
-                k.AutoIncrementSeed = c.AutoIncrementSeed
-            Next
-            For Each r As System.Data.DataRow In BaseTable.Rows
-                b.ImportRow(r)
-            Next
-            Dim t As New DataTable(name, b) With {.SourceName = SourceName, .ConnectionName = ConnectionName}
-            For i = 0 To BaseTable.Rows.Count - 1
-                Dim a = DataRow.Wrap(BaseTable.Rows(i)), w = DataRow.Wrap(t.BaseTable.Rows(i))
-                w.RowId = a.RowId
-                w.SetLock(a.Locked, a.LockDirty)
-            Next
-            Return t
-        End Function
     End Class
 
     ''' <summary>A column of a DataTable.</summary>
@@ -252,13 +221,10 @@ Namespace Foxtable
         Inherits DataRowEventArgs
         Public ReadOnly Property DataCol As DataCol
         Public ReadOnly Property OldValue As Object
-        ''' <summary>DataColChanging: the value about to be stored; a handler may change it (or set Cancel).</summary>
-        Public Property NewValue As Object
-        Public Sub New(t As DataTable, r As DataRow, c As DataCol, oldValue As Object, newValue As Object)
+        Public Sub New(t As DataTable, r As DataRow, c As DataCol, oldValue As Object)
             MyBase.New(t, r)
             DataCol = c
             Me.OldValue = oldValue
-            Me.NewValue = newValue
         End Sub
     End Class
 
@@ -275,6 +241,5 @@ Namespace Foxtable
 
     Public Class BeforeCloseProjectEventArgs
         Inherits EventArgs
-        Public Property Cancel As Boolean
     End Class
 End Namespace

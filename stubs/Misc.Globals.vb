@@ -1,6 +1,6 @@
 ' Stand-in for the host's services: Process (hands a file or address to xdg-open, or lp for Verb "Print"), FileSys,
 ' Syscmd.Project (Exit; Update and OpenExcelTemplate only say that the vendor's update server and the template
-' designer are not here), GetImage, ComputerId, InstalledPrinters (one stand-in entry when CUPS has none), Output,
+' designer are not here), GetImage, ComputerId, InstalledPrinters (the system's CUPS list), Output,
 ' SpecialFolder.
 Imports System.IO
 Imports System.Windows.Forms
@@ -28,16 +28,10 @@ Namespace Foxtable
             End Get
         End Property
 
-        ''' <summary>The system's printers; one stand-in entry when none is installed.</summary>
+        ''' <summary>The system's (CUPS) printers.</summary>
         Public ReadOnly Property InstalledPrinters As List(Of String)
             Get
-                Dim list As New List(Of String)
-                Try
-                    list.AddRange(System.Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)())
-                Catch ex As Exception
-                End Try
-                If list.Count = 0 Then list.Add("默认打印机")
-                Return list
+                Return System.Drawing.Printing.PrinterSettings.InstalledPrinters.Cast(Of String)().ToList()
             End Get
         End Property
     End Module

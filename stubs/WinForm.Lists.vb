@@ -42,18 +42,14 @@ Namespace Foxtable.WinForm
             Nodes = New TreeNodes(_tv.Nodes)
             AddHandler _tv.AfterSelect, Sub(s, e) If e.Node IsNot Nothing Then Fire("AfterSelect", New TreeViewEventArgs With {.Node = e.Node})
             AddHandler _tv.NodeMouseClick, Sub(s, e) If e.Node IsNot Nothing Then Fire("NodeMouseClick", New TreeViewEventArgs With {.Node = e.Node})
-            AddHandler _tv.NodeMouseDoubleClick, Sub(s, e) If e.Node IsNot Nothing Then Fire("NodeMouseDoubleClick", New TreeViewEventArgs With {.Node = e.Node})
         End Sub
 
         Public ReadOnly Property Nodes As TreeNodes
 
-        Public Property SelectedNode As CustomTreeNodeProperty
+        Public ReadOnly Property SelectedNode As CustomTreeNodeProperty
             Get
                 Return TryCast(_tv.SelectedNode, CustomTreeNodeProperty)
             End Get
-            Set(v As CustomTreeNodeProperty)
-                _tv.SelectedNode = v
-            End Set
         End Property
 
         ''' <summary>Test hook: a click on the node (select it, NodeMouseClick). Finds it by Name ("a" or "a\b").</summary>

@@ -107,6 +107,9 @@ public static class FeeTests
         Click(f, "Button1");
         Equal(3, T("pj2").DataRows.Count);
         Check(!T("pj2").HasChanges(), "lines saved");
+        T("pj1").AddNew();
+        f.Close();
+        Check(!T("pj1").HasChanges(), "pj1 saved on close");
     }
 
     [Test] public static void H4_PickStudents()

@@ -100,6 +100,8 @@ Public Class StockTests
         Answer(DialogResult.Yes)
         menu.Items(1).PerformClick()
         Check(r("作废") = False AndAlso r.IsNull("作废日期"), "restored")
+        r("已开否") = True
+        Equal("已开", CType(pjrk.RaiseCellEvent("DrawCell", "票据号"), DrawCellEventArgs).Style, "issued style")
         r("开具单位") = "某单位"
         Answer(DialogResult.OK)
         menu.Items(0).PerformClick()

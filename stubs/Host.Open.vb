@@ -17,12 +17,22 @@ Namespace Foxtable
             Tables.LoadProject()
             Fire("Project", "AfterOpenProject", Nothing)
             Fire("Project", "Timer", Nothing)
-            If showWindow Then MainWindow.Show()
+            If showWindow Then
+                ' While its window is open the host raises the project's Timer event again every minute.
+                _timer = New System.Windows.Forms.Timer With {.Interval = 60000}
+                AddHandler _timer.Tick, Sub() Fire("Project", "Timer", Nothing)
+                _timer.Start()
+                MainWindow.Show()
+            End If
         End Sub
+
+        Private _timer As System.Windows.Forms.Timer
 
         ''' <summary>Closes the project: BeforeCloseProject, then the forms and the data source.</summary>
         Public Sub CloseProject()
             If ProjectXml Is Nothing Then Return
+            _timer?.Dispose()
+            _timer = Nothing
             Fire("Project", "BeforeCloseProject", New BeforeCloseProjectEventArgs())
             For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().ToList()
                 f.Close()

@@ -129,13 +129,6 @@ Namespace Foxtable
                     Dim c = t.Columns.Add(cname, ColumnType(CStr(If(TypeOf rd("type") Is DBNull, "", rd("type")))))
                     If c.DataType Is GetType(Boolean) Then c.DefaultValue = False
                     If Convert.ToInt64(rd("pk")) = 1 AndAlso c.DataType Is GetType(Integer) Then c.AutoIncrement = True
-                    Dim dflt = TryCast(rd("dflt_value"), String)
-                    If dflt IsNot Nothing AndAlso c.DataType IsNot GetType(Boolean) Then
-                        Try
-                            c.DefaultValue = FromDb(dflt.Trim("'"c), c.DataType)
-                        Catch ex As Exception
-                        End Try
-                    End If
                 End While
             End Using
             If cols.Count = 0 Then Throw New InvalidOperationException("数据库中没有表: " & name)

@@ -92,7 +92,6 @@ Public Class MaintenanceTests
         OpenProject()
         Dim f = Open("模板设置")
         Equal("默认模板", f.Controls("TextBox2").Value)
-        Tables("fsmb1").Current.DataRow.Locked = True
         Answer(DialogResult.OK)
         Click(f, "Button5")
         Equal("请先点击上方的【修改模板】按钮后再增加分录信息", LastMessage)

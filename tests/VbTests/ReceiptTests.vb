@@ -237,7 +237,6 @@ Public Class ReceiptTests
         Click("录入_查找单据", "dw")
         Equal("0001", Tables("fssr1").Current("编号"), "found receipt")
         Tables("fssr1").Current("作废") = True
-        Ctl("录入", "PictureBox1").RefreshImage()
         Equal("作废.png", Ctl("录入", "PictureBox1").File)
         Tables("fssr1").Current("作废") = False
         Tables("fssr1").Position = Tables("fssr1").FindRow("编号='0005'")

@@ -68,7 +68,6 @@ Public Class VoucherTests
         R.Click("ZJWL_录入", "xs")
         Equal("1001", Tables("zjwl1").Current("编号"))
         Tables("zjwl1").Current("审核") = True
-        R.Ctl("ZJWL_录入", "PictureBox1").RefreshImage()
         Equal("审核.jpg", R.Ctl("ZJWL_录入", "PictureBox1").File)
         DataTables("zjwl1").Save()
         R.Click("ZJWL_录入", "cz")

@@ -5,8 +5,7 @@ Namespace Foxtable
     Partial Public Class Table
         Public WriteOnly Property ShowTable As String
             Set(value As String)
-                _source = Tables(value)
-                UseBindingSource(_source.BindingSource)
+                ShowRowsOf(Tables(value))
             End Set
         End Property
     End Class

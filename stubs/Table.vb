@@ -13,6 +13,7 @@ Namespace Foxtable
         Private _keyFilter As String
         Private _parent As Table, _parentCol As String, _childCol As String
         Private _source As Table
+        Private ReadOnly _views As New List(Of Table)
         Private _grandTotal As Boolean
         Private _tipCell As DataGridViewCell
         Private _lastPos As Integer = -2, _lastRow As System.Data.DataRow, _binding As Boolean
@@ -31,8 +32,7 @@ Namespace Foxtable
             UseBindingSource(BindingSource)
             If String.IsNullOrEmpty(source) Then Return
             If source.Contains(".") AndAlso Not String.Equals(source, name, StringComparison.OrdinalIgnoreCase) Then
-                _source = Tables(source)
-                UseBindingSource(_source.BindingSource)
+                ShowRowsOf(Tables(source))
             ElseIf source.Contains(".") Then
                 Dim p = source.Split("."c)
                 _parent = Tables(p(0))
@@ -49,6 +49,14 @@ Namespace Foxtable
                 _data = DataTables(source)
                 Bind(New System.Data.DataView(_data.BaseTable))
             End If
+        End Sub
+
+        ''' <summary>Shows the rows of another table (with its filter, position and totals) in this grid.</summary>
+        Private Sub ShowRowsOf(s As Table)
+            _source = s
+            UseBindingSource(s.BindingSource)
+            s._views.Add(Me)
+            AddHandler Grid.Disposed, Sub() s._views.Remove(Me)
         End Sub
 
         Private Sub UseBindingSource(bs As BindingSource)
@@ -254,10 +262,14 @@ Namespace Foxtable
         End Property
 
         Friend Sub UpdateTotals()
+            Dim owner = If(_source, Me)
             For Each gc As DataGridViewColumn In Grid.Columns
                 Dim c As Col = Nothing
-                If gc.DataPropertyName = "" OrElse Not _colMap.TryGetValue(gc.DataPropertyName, c) Then Continue For
-                gc.HeaderText = gc.DataPropertyName & If(_grandTotal AndAlso c.GrandTotal, " [合计 " & Total(gc.DataPropertyName) & "]", "")
+                If gc.DataPropertyName = "" OrElse Not owner._colMap.TryGetValue(gc.DataPropertyName, c) Then Continue For
+                gc.HeaderText = gc.DataPropertyName & If(owner._grandTotal AndAlso c.GrandTotal, " [合计 " & Total(gc.DataPropertyName) & "]", "")
+            Next
+            For Each v In _views.ToList()
+                v.UpdateTotals()
             Next
         End Sub
 

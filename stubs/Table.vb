@@ -624,8 +624,8 @@ Namespace Foxtable
             Return _tables.ContainsKey(name)
         End Function
 
-        ''' <summary>A Table for every &lt;Table&gt; of project.xml and every "parent.child" of its &lt;Relation&gt;s,
-        ''' with their events; &lt;Event Target=...&gt; bind events of other targets.</summary>
+        ''' <summary>A Table for every &lt;Table&gt; of project.xml and every "parent.child" of its &lt;Relation&gt;s
+        ''' (their events are bound by DataStore.Open and Host.OpenProject).</summary>
         Public Sub LoadProject()
             _tables.Clear()
             _main = Nothing
@@ -634,16 +634,10 @@ Namespace Foxtable
             For Each t In x.Elements("Table")
                 _tables(t.@Name) = New Table(t.@Name, t.@Name)
                 If _main Is Nothing AndAlso String.Equals(t.@Main, "true", StringComparison.OrdinalIgnoreCase) Then _main = _tables(t.@Name)
-                For Each ev In t.Elements("Event")
-                    Host.Bind(t.@Name, ev.@Name, ev.@Handler)
-                Next
             Next
             For Each r In x.Elements("Relation")
                 Dim n = r.@Parent & "." & r.@Child
                 If Contains(r.@Parent) AndAlso Not Contains(n) Then _tables(n) = New Table(n, n)
-            Next
-            For Each ev In x.Elements("Event").Where(Function(e) e.@Target <> "")
-                Host.Bind(ev.@Target, ev.@Name, ev.@Handler)
             Next
         End Sub
 

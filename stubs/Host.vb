@@ -22,17 +22,23 @@ Namespace Foxtable
         End Function
 
         ''' <summary>Raises the handler bound to an event; False when none is bound.</summary>
-        Public Function Fire(target As String, eventName As String, e As Object) As Boolean
+        Public Function Fire(target As String, eventName As String, e As Object, Optional sender As Object = Nothing) As Boolean
             Dim handler As String = Nothing
             If Not _bindings.TryGetValue(target & "|" & eventName, handler) Then Return False
-            Invoke(handler, e)
+            Invoke(handler, e, sender)
             Return True
         End Function
 
-        ''' <summary>Calls "part:Handler" with the event's arguments (or none, for handlers that take none).</summary>
-        Public Sub Invoke(handler As String, e As Object)
+        ''' <summary>Calls "part:Handler" with the event's arguments, with none for handlers that take none, and as
+        ''' (sender, EventArgs.Empty) for a WinForms-style handler (the sender: the WinForms control).</summary>
+        Public Sub Invoke(handler As String, e As Object, Optional sender As Object = Nothing)
             Dim m As MethodInfo = Resolve(handler)
-            Dim args As Object() = If(m.GetParameters().Length = 0, New Object() {}, New Object() {e})
+            Dim args As Object()
+            Select Case m.GetParameters().Length
+                Case 0 : args = {}
+                Case 2 : args = {sender, EventArgs.Empty}
+                Case Else : args = {e}
+            End Select
             Try
                 m.Invoke(Nothing, args)
             Catch ex As TargetInvocationException

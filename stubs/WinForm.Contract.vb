@@ -14,7 +14,6 @@ Namespace Foxtable.WinForm
         Friend Xml As XElement
         Private _text As String
         Private _base As SWF.Form
-        Private ReadOnly _twoArg As New Dictionary(Of String, MethodInfo)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly _tables As New List(Of String)
         Friend Unbinds As New List(Of Action)
         Friend Errors As SWF.ErrorProvider
@@ -100,24 +99,11 @@ Namespace Foxtable.WinForm
         Friend Sub FireEvent(ctl As String, ev As String, e As FormEventArgs, sender As Object)
             e.Form = Me
             If _building Then Return
-            Dim target = If(ctl Is Nothing, Name, Name & "/" & ctl)
-            Dim m As MethodInfo = Nothing
-            If _twoArg.TryGetValue(target & "|" & ev, m) Then
-                Try
-                    m.Invoke(Nothing, {sender, EventArgs.Empty}) ' a (sender, e) handler gets the WinForms control
-                Catch ex As TargetInvocationException
-                    System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
-                End Try
-            Else
-                Host.Fire(target, ev, e)
-            End If
+            Host.Fire(If(ctl Is Nothing, Name, Name & "/" & ctl), ev, e, sender)
         End Sub
 
         Private Sub Bind(ctl As String, ev As String, handler As String)
-            Dim target = If(ctl Is Nothing, Name, Name & "/" & ctl)
-            Host.Bind(target, ev, handler)
-            Dim m = Host.Resolve(handler)
-            If m.GetParameters().Length = 2 Then _twoArg(target & "|" & ev) = m
+            Host.Bind(If(ctl Is Nothing, Name, Name & "/" & ctl), ev, handler)
         End Sub
 
         Private Shared ReadOnly HandlerRef As New Regex("^\d{3}:\w+$")

@@ -26,7 +26,7 @@ Namespace Foxtable
                 Dim e As New BeforeConnectOuterDataSourceEventArgs(name, ProjectPath)
                 Host.Fire("Project", "BeforeConnectOuterDataSource", e)
                 Dim m = Regex.Match(If(e.ConnectionString, ""), "Data Source\s*=\s*([^;]+)", RegexOptions.IgnoreCase)
-                Dim file = If(m.Success, m.Groups(1).Value.Trim(), ProjectPath & "data/" & name & ".mdb").Replace("\"c, "/"c)
+                Dim file = Xl.LocalPath(If(m.Success, m.Groups(1).Value.Trim(), ProjectPath & "data/" & name & ".mdb"))
                 Dim create = Not IO.File.Exists(file)
                 If create Then Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(file)))
                 Dim cn As New SqliteConnection("Data Source=" & file)

@@ -17,6 +17,7 @@ Namespace Foxtable
         Private _grandTotal As Boolean
         Private _tipCell As DataGridViewCell
         Private _lastPos As Integer = -2, _lastRow As System.Data.DataRow, _binding As Boolean
+        Private _added As System.Data.DataRow
         Private ReadOnly _colMap As New Dictionary(Of String, Col)(StringComparer.OrdinalIgnoreCase)
         Friend ReadOnly CheckedRows As New HashSet(Of System.Data.DataRow)
 
@@ -72,6 +73,12 @@ Namespace Foxtable
 
         Private Sub ListChanged(sender As Object, e As EventArgs)
             UpdateTotals()
+            ' A row the code added while the filter hid it becomes current once its values show it.
+            If _added IsNot Nothing AndAlso IndexOf(_added) >= 0 Then
+                Dim r = _added
+                _added = Nothing
+                Position = IndexOf(r)
+            End If
         End Sub
 
         ''' <summary>PositionChanged fires when the position or the row at it changes (not on edits).</summary>
@@ -222,6 +229,7 @@ Namespace Foxtable
             If last Is Nothing Then Return Nothing
             Dim p = IndexOf(last.BaseRow)
             If p >= 0 Then Position = p
+            _added = If(p >= 0, Nothing, last.BaseRow)
             Return New Row(Me, last.BaseRow)
         End Function
 

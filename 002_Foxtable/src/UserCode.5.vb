@@ -129,11 +129,13 @@ Partial Public Module UserCode
             Dim closePos As Integer = str.IndexOf(")")
             Dim dashPos As Integer = str.IndexOf("-")
 
-            ' The payer text must hold "(", "-" and ")" in that order, or Substring throws. For
-            ' "A(3-2)" the open bracket is at 1, the dash at 3 and the close bracket at 5, so 分组一
-            ' is "3" and 分组二 is "2".
-            rspj("分组一") = str.Substring(openPos + 1, dashPos - openPos - 1)
-            rspj("分组二") = str.Substring(dashPos + 1, closePos - dashPos - 1)
+            ' A picked payer reads "name(g1-g2)": for "A(3-2)" the open bracket is at 1, the dash at 3
+            ' and the close bracket at 5, so 分组一 is "3" and 分组二 is "2". A typed payer (its box
+            ' refuses "(") keeps both groups empty.
+            If openPos >= 0 Then
+                rspj("分组一") = str.Substring(openPos + 1, dashPos - openPos - 1)
+                rspj("分组二") = str.Substring(dashPos + 1, closePos - dashPos - 1)
+            End If
 
             For j As Integer = 0 To OO_00oOO.DataTables("temp_print").DataRows.Count - 1
 

@@ -229,7 +229,7 @@ Partial Public Module UserCode
     Public Sub AjWV4ROzuiQuqYmgp(ByVal e As Foxtable.ControlEventArgs) '交款人数据合并
 
         Dim merge1 As New Merger()
-        merge1.SourcePath = "D:\foxtable\自做项目\事业单位票据管理\Attachments\交款人.xls"
+        merge1.SourcePath = Foxtable.ProjectPath & "Attachments\交款人.xls"
         merge1.SourceTableName = "jkrwh$"
 
         merge1.DataTableName = "jkrwh"

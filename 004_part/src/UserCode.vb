@@ -696,6 +696,7 @@ CF:
         PowerUnits(3) = " Million "
         PowerUnits(4) = " Billion "
         PowerUnits(5) = " Trillion "
+        PowerUnits(6) = " Quadrillion "
 
         If MyNumber.Length > 16 Then
             MessageBox.Show("EUNumber不能转换超过16个有效数字的整数！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)

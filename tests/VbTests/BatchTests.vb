@@ -52,6 +52,14 @@ Public Class BatchTests
         Equal(1, f.GetChildRows("fssr2").Count, "its line")
         Dim b = DataTables("pjrk").Find("票据号='0006'")
         Check(CBool(b("已开否")) AndAlso CDbl(b("金额")) = 50, "bill 0006 issued")
+        R.Stock("01", "0007", "0008")
+        R.Ctl("录入_批量", "TextBox1").Value = "赵一,钱二,"
+        R.Ctl("录入_批量", "TextBox3").Value = "0007,0008,"
+        Answer(DialogResult.OK)
+        R.Click("录入_批量", "bc")
+        Equal("2张票据保存成功!", LastMessage, "typed payers")
+        f = DataTables("fssr1").Find("编号='0008'")
+        Check(f IsNot Nothing AndAlso "钱二" = CStr(f("交款人")) AndAlso f.IsNull("分组一"), "receipt 0008, no groups")
         R.Click("录入_批量", "dy")
         Equal(2, Tables("批量打印_Table1").Rows.Count, "the batch to print")
     End Sub

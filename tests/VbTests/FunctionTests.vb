@@ -35,6 +35,7 @@ Public Class FunctionTests
     <Test> Public Sub I4_English()
         Equal("One Dollar And One Cent", EUMoney("1.01"))
         Equal("Twelve Thousand Three Hundred And Forty Five", EUNumber("12345"))
+        Equal("One Quadrillion Five", EUNumber("1000000000000005"))
         Answer(DialogResult.OK)
         Equal("", EUNumber("12345678901234567"))
         Equal("EUNumber不能转换超过16个有效数字的整数！", LastMessage)

@@ -31,10 +31,10 @@ Namespace Foxtable
             Return If(TypeOf v Is DBNull, Nothing, v)
         End Function
 
-        ''' <summary>Nothing, and "" in a non-text column, store DBNull.</summary>
+        ''' <summary>Nothing and "" store DBNull (so does a blank in a non-text column).</summary>
         Friend Shared Function ToColumn(c As System.Data.DataColumn, v As Object) As Object
             If v Is Nothing OrElse TypeOf v Is DBNull Then Return DBNull.Value
-            If c.DataType IsNot GetType(String) AndAlso TypeOf v Is String AndAlso CStr(v).Trim() = "" Then Return DBNull.Value
+            If TypeOf v Is String AndAlso If(c.DataType Is GetType(String), CStr(v), CStr(v).Trim()) = "" Then Return DBNull.Value
             Return v
         End Function
 
@@ -110,6 +110,12 @@ Namespace Foxtable
                 Host.Fire(t.Name, "DataRowDeleting", e)
                 If e.Cancel Then Return
             End If
+            ' As the host does, the child rows of the project's relations go with their parent.
+            For Each rel As System.Data.DataRelation In BaseRow.Table.ChildRelations
+                For Each c In BaseRow.GetChildRows(rel)
+                    Wrap(c).Delete()
+                Next
+            Next
             BaseRow.Delete()
         End Sub
 

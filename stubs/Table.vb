@@ -184,6 +184,9 @@ Namespace Foxtable
             Return -1
         End Function
 
+        ''' <summary>The user adds a row with the Down key on the last row (or in an empty grid).</summary>
+        Public Property AllowAddNew As Boolean
+
         Public ReadOnly Property Rows As New Rows(Me)
 
         Public ReadOnly Property Cols As New Cols(Me)
@@ -352,6 +355,11 @@ Namespace Foxtable
                 AddHandler .CellMouseClick, AddressOf OnCellClick
                 AddHandler .DataBindingComplete, Sub() HideInternalColumns()
                 AddHandler .KeyDown, Sub(s As Object, e As KeyEventArgs) If e.KeyCode = Keys.F4 AndAlso .CurrentCell IsNot Nothing Then CellButton(.CurrentCell.RowIndex, .CurrentCell.ColumnIndex)
+                AddHandler .KeyDown, Sub(s As Object, e As KeyEventArgs)
+                                         If e.KeyCode <> Keys.Down OrElse Not AllowAddNew OrElse Position <> BindingSource.Count - 1 Then Return
+                                         AddNew()
+                                         e.Handled = True
+                                     End Sub
                 AddHandler .DataError, Sub(s As Object, e As DataGridViewDataErrorEventArgs)
                                            e.ThrowException = False
                                            MessageBox.Show(e.Exception.Message, Name)
@@ -671,6 +679,7 @@ Namespace Foxtable
                 _switching = True
                 Try
                     _main = value
+                    MainWindow.ShowPage(value)
                     Host.Fire("Project", "MainTableChanging", New MaintableChangingEventArgs())
                     Host.Fire("Project", "MainTableChanged", EventArgs.Empty)
                 Finally

@@ -1,6 +1,6 @@
 ' Stand-in for one Visual Basic runtime member, StrConv, whose SimplifiedChinese and TraditionalChinese conversions
 ' throw PlatformNotSupportedException under Mono: those two map each character through Unihan's kSimplifiedVariant /
-' kTraditionalVariant (the first one listed); every other conversion is left to Microsoft.VisualBasic.Strings.StrConv.
+' kTraditionalVariant (the first listed that differs from the character); every other conversion is left to Microsoft.VisualBasic.Strings.StrConv.
 ' Code that imports Foxtable (part 004) reaches this one before the project-level Microsoft.VisualBasic import.
 Imports Microsoft.VisualBasic
 
@@ -19,9 +19,11 @@ Namespace Foxtable
                 Dim cp = Char.ConvertToUtf32(str, i)
                 Dim width = If(Char.IsSurrogatePair(str, i), 2, 1)
                 Dim target As String = Nothing
-                ' A value lists code points, e.g. "U+570B" or "U+4E11 U+919C" (possibly with a <source tag).
+                ' A value lists code points, e.g. "U+570B" or "U+4E11 U+919C" (possibly with a <source tag); the
+                ' first that differs from the character is taken ("U+5F00 U+958B" for 开 lists 开 itself first).
                 If variants.TryGetValue(cp, target) Then
-                    sb.Append(Char.ConvertFromUtf32(Convert.ToInt32(target.Split(" "c)(0).Split("<"c)(0).Substring(2), 16)))
+                    Dim cps = target.Split(" "c).Select(Function(v) Convert.ToInt32(v.Split("<"c)(0).Substring(2), 16))
+                    sb.Append(Char.ConvertFromUtf32(cps.Where(Function(v) v <> cp).DefaultIfEmpty(cp).First()))
                 Else
                     sb.Append(str, i, width)
                 End If

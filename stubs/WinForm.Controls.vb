@@ -240,7 +240,15 @@ Namespace Foxtable.WinForm
         Public Sub New()
             MyBase.New(New SWF.ComboBox With {.Width = 150})
             _cb = DirectCast(Base, SWF.ComboBox)
-            AddHandler _cb.TextChanged, Sub() Changed("TextChanged", "ValueChanged")
+            ' Mono raises TextChanged for the first pick only; later picks raise SelectedIndexChanged alone.
+            Dim shown = ""
+            Dim textChanged As EventHandler = Sub()
+                                                  If _cb.Text = shown Then Return
+                                                  shown = _cb.Text
+                                                  Changed("TextChanged", "ValueChanged")
+                                              End Sub
+            AddHandler _cb.TextChanged, textChanged
+            AddHandler _cb.SelectedIndexChanged, textChanged
             AddHandler _cb.DropDown, Sub() Fire("DropDownOpening", New ControlEventArgs)
             AddHandler _cb.DropDownClosed, Sub() Fire("DropDownClosed", New ControlEventArgs)
             AddHandler _cb.SelectionChangeCommitted, Sub() Fire("SelectionChangeCommitted", New ControlEventArgs)
@@ -256,6 +264,17 @@ Namespace Foxtable.WinForm
                 _cb.Items.Clear()
                 If Not String.IsNullOrEmpty(v) Then _cb.Items.AddRange(v.Split("|"c))
                 _cb.Text = t
+            End Set
+        End Property
+
+        ''' <summary>An empty text also drops the selected item (Mono keeps it, so picking it again would change nothing).</summary>
+        Public Overrides Property Text As String
+            Get
+                Return _cb.Text
+            End Get
+            Set(v As String)
+                If v = "" Then _cb.SelectedIndex = -1
+                _cb.Text = v
             End Set
         End Property
 

@@ -103,6 +103,12 @@ Namespace Foxtable
     ''' <summary>The main window: the ribbon's commands and the project's forms in menus, a page per main table, the main form.</summary>
     Public NotInheritable Class MainWindow
         Public Shared Property Window As SWF.Form
+        Private Shared _tabs As SWF.TabControl
+
+        ''' <summary>Shows the page of the main table t, as the host does when the code sets MainTable.</summary>
+        Friend Shared Sub ShowPage(t As Table)
+            If Window IsNot Nothing AndAlso t IsNot Nothing AndAlso _tabs.TabPages.ContainsKey(t.Name) Then _tabs.SelectedTab = _tabs.TabPages(t.Name)
+        End Sub
 
         Public Shared Sub Show()
             If Window IsNot Nothing Then Window.Close()
@@ -131,10 +137,11 @@ Namespace Foxtable
             Next
             AddHandler tabs.SelectedIndexChanged, Sub() If tabs.SelectedTab IsNot Nothing Then MainTable = Tables(tabs.SelectedTab.Name)
             w.Controls.Add(tabs)
+            _tabs = tabs
             w.Controls.Add(menu)
             w.MainMenuStrip = menu
             Window = w
-            AddHandler w.FormClosed, Sub() Window = Nothing
+            AddHandler w.Disposed, Sub() Window = Nothing
             w.Show()
             Dim main = CStr(px.Attribute("MainForm"))
             If Not String.IsNullOrEmpty(main) Then

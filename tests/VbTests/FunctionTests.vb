@@ -58,7 +58,7 @@ Public Class FunctionTests
         Equal("ａｂ１", StrToWide("ab1"))
         Equal("ab1", StrToNarrow("ａｂ１"))
         Equal("国语", StrToSimplified("國語"))
-        Equal("國語", StrToTraditional("国语"))
+        Equal("國語會計開票個萬", StrToTraditional("国语会计开票个万"))
         Equal("Hello World", StrToTitleCase("hello world"))
     End Sub
 End Class

@@ -11,6 +11,10 @@ Public Class MaintenanceTests
         End Using
     End Function
 
+    Private Shared Sub KeyDown(c As Control, key As Keys)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(key)})
+    End Sub
+
     <Test> Public Sub G1_Payers()
         Dim folder = OpenProject()
         Dim wb As New HSSFWorkbook()
@@ -64,7 +68,9 @@ Public Class MaintenanceTests
         Click(f, "Button2")
         Equal(n, Tables("jldw").Rows.Count)
         Dim k = Open("收款项目")
-        Tables("skxm").AddNew()
+        Dim n0 = Tables("skxm").Rows.Count
+        KeyDown(Tables("收款项目_Table1").Grid, Keys.Down)
+        Equal(n0 + 1, Tables("skxm").Rows.Count, "the user adds an item")
         Answer(DialogResult.OK)
         Click(k, "Button1")
         Equal("请输入项目", LastMessage)
@@ -72,6 +78,9 @@ Public Class MaintenanceTests
         Answer(DialogResult.OK)
         Click(k, "Button1")
         Equal(DataRowState.Unchanged, DataTables("skxm").Find("收款项目 = '学费收入'").RowState, "item saved")
+        Dim m = DataTables("sfxm").DataRows.Count
+        KeyDown(Open("收费项目列表").Controls("收费项目列表_table1").Grid, Keys.Down)
+        Equal(m + 1, DataTables("sfxm").DataRows.Count, "the user adds a fee item")
         Dim p = Open("领用人维护")
         Click(p, "Button1")
         Answer(DialogResult.OK)
@@ -87,6 +96,15 @@ Public Class MaintenanceTests
         Click(d, "Button4")
         Equal(1, Tables("默认信息维护_table4").Rows.Count, "agent default list")
         Equal("孙会计", Tables("默认信息维护_table4").Current("临时项目"))
+        Dim t4 = Tables("默认信息维护_table4")
+        Answer("李出纳")
+        Click(d, "Button4")
+        GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(t4.Grid, {EventArgs.Empty})
+        t4.Position = t4.FindRow("临时项目 = '李出纳'")
+        Click(d, "Button5")
+        t4.Position = t4.FindRow("临时项目 = '孙会计'")
+        Click(d, "Button5")
+        Equal("孙会计", DataTables("lrcz").Find("临时列名 = 'JBR' And 备注 = '默认值'")?("临时项目"), "the default moved")
     End Sub
 
     <Test> Public Sub G3_Templates()
@@ -128,10 +146,12 @@ Public Class MaintenanceTests
         Equal(Not was, cb1.Enabled, "toggle")
         DataTables("jldw").AddNew()("计量单位") = "箱"
         DataTables("jldw").Save()
+        ReceiptTests.Stock("01", "0001")
         Answer(DialogResult.OK, DialogResult.Yes, DialogResult.OK)
         Click(f, "Button2")
         Equal("初始完成,系统将自动关闭,请手动再次打开!", LastMessage)
         Equal(0L, Db(folder, "select count(*) from jldw"), "emptied")
+        Equal(0L, Db(folder, "select count(*) from pjrk"), "bills deleted with their batches")
         Equal(0.0, Db(folder, "select sum(je) from tjxx"), "tjxx zeroed")
         Application.DoEvents() ' the quit the exit posted
     End Sub

@@ -114,7 +114,7 @@ Public Class ReceiptTests
         Answer(DialogResult.OK)
         Tables("fssr1.fssr2").Current("标准") = "9x"
         Check(LastMessage.StartsWith("66标准字段格式不正确"), "标准 refused")
-        Equal("", CStr(Tables("fssr1.fssr2").Current("标准")), "标准 cleared")
+        Check(Tables("fssr1.fssr2").Current.IsNull("标准"), "标准 cleared")
         Tables("录入_Table1").RaiseCellEvent("MouseEnterCell", "标准")
         Check(Tables("录入_Table1").Grid.Rows(0).Cells("标准").ToolTipText.StartsWith("此标准格式"), "tooltip on 标准")
         Dim x = DataTables("sfxm").AddNew()

@@ -83,9 +83,12 @@ Public Class StartTests
         Dim r = DataTables("zjwl1").AddNew()
         r("编号") = "0000009"
         DataTables("zjwl1").Save()
+        MainWindow.Show()
+        Forms("main").Close()
         MainTable = Tables("zjwl1")
         Check(Forms("main").Opened, "a plain user is sent to main")
         Equal("0000009", Vars("djbh1"))
+        Equal("zjwl1", All(MainWindow.Window).OfType(Of TabControl)().First().SelectedTab.Name, "the window shows the main table's page")
         Forms("main").Close()
         User.Type = UserTypeEnum.Developer
         Try

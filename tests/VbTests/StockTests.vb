@@ -77,6 +77,7 @@ Public Class StockTests
         Answer(DialogResult.Yes, DialogResult.OK)
         Click(f, "Button2")
         Check(DataTables("pjlyjl").Find("起始号 = '300'") Is Nothing, "batch 300 deleted")
+        Equal(2, DataTables("pjrk").DataRows.Count, "its bills deleted with it")
         Answer(DialogResult.OK)
         Click(f, "Button4")
         Equal("有未保存的数据,请保存或者删除后再退出", LastMessage)
@@ -107,6 +108,10 @@ Public Class StockTests
         menu.Items(0).PerformClick()
         Equal("此单据已经参与过业务,不允许通过此功能作废!", LastMessage)
         Check(r("作废") = False, "used bill not voided")
+        r("已开否") = False : r("开具单位") = "" ' freed as 002's number change frees it
+        Answer(DialogResult.Yes)
+        menu.Items(0).PerformClick()
+        Check(r("作废") = True, "a freed bill voided")
     End Sub
 
     <Test> Public Sub D4_TypesAndUnits()

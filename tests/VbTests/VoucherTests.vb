@@ -13,15 +13,26 @@ Public Class VoucherTests
         DataTables("zjwl1").Save()
     End Sub
 
+    ''' <summary>Picks an item from a combo box's list, as the user does.</summary>
+    Private Shared Sub Pick(box As String, item As String)
+        Dim c = R.Ctl("ZJWL_录入", box)
+        c.OpenDropDown()
+        Dim cb = CType(c.BaseControl, ComboBox)
+        cb.SelectedIndex = cb.Items.IndexOf(item)
+    End Sub
+
     <Test> Public Sub C1_C2_AddSaveModifyDelete()
         OpenProject()
-        R.Stock("02", "1001", "1002")
+        R.Stock("02", "1001", "1002", "1003")
+        Dim v = DataTables("zjwl1").AddNew()
+        v("编号") = "0999" : v("经办人") = "王五" : v("复核人") = "李四"
+        DataTables("zjwl1").Save()
         Forms("ZJWL_录入").Open()
         R.Click("ZJWL_录入", "zj")
         Equal(1, Tables("zjwl1.zjwl2").Rows.Count, "init_rowzj lines")
         Dim no = R.Ctl("ZJWL_录入", "ComboBox2")
         no.OpenDropDown()
-        Equal("1001|1002", no.ComboList)
+        Equal("1001|1002|1003", no.ComboList)
         Dim f = DataTables("fssr1").AddNew()
         f("编号") = "1009"
         DataTables("fssr1").Save()
@@ -30,9 +41,10 @@ Public Class VoucherTests
         Equal("您选择的票据号已经开具或者作废,请重新选择!", LastMessage)
         Equal(Nothing, no.Value, "used number cleared")
         no.Value = "1001"
+        Pick("ComboBox5", "王五")
+        Pick("ComboBox6", "李四")
         Tables("zjwl1.zjwl2").Current("收款项目") = "押金"
         Tables("zjwl1.zjwl2").Current("金额") = 100
-        R.Ctl("ZJWL_录入", "ComboBox6").Value = "李四"
         R.Ctl("ZJWL_录入", "DateTimePicker1").Value = Date.Today
         R.Click("ZJWL_录入", "bc")
         Equal("付款人为必填项,请输入后再保存", R.Ctl("ZJWL_录入", "ComboBox1").Error, "refused")
@@ -50,9 +62,22 @@ Public Class VoucherTests
         R.Click("ZJWL_录入", "bc")
         Equal("已经将原单号:1001改为:1002", Messages(Messages.Count - 2))
         Check(Not Bill("1001") AndAlso Bill("1002"), "1001 freed, 1002 issued")
+        R.Click("ZJWL_录入", "zj")
+        Pick("ComboBox5", "王五")
+        Pick("ComboBox6", "李四")
+        no.Value = "1003"
+        Tables("zjwl1.zjwl2").Current("收款项目") = "押金"
+        Tables("zjwl1.zjwl2").Current("金额") = 50
+        R.Ctl("ZJWL_录入", "ComboBox1").Value = "某公司"
+        R.Ctl("ZJWL_录入", "DateTimePicker1").Value = Date.Today
+        Answer(DialogResult.OK)
+        R.Click("ZJWL_录入", "bc")
+        Equal("保存成功!", LastMessage, "the same people picked again")
+        Check("王五李四" = CStr(Tables("zjwl1").Current("经办人")) & CStr(Tables("zjwl1").Current("复核人")), "picks reach the voucher")
+        R.Click("ZJWL_录入", "xs")
         Answer(DialogResult.Yes)
         R.Click("ZJWL_录入", "scdj")
-        Equal(0, DataTables("zjwl1").DataRows.Count, "voucher deleted")
+        Equal(2, DataTables("zjwl1").DataRows.Count, "voucher deleted")
         Check(Not Bill("1002"), "1002 freed")
     End Sub
 

@@ -102,3 +102,5 @@ INSERT INTO fsmb2 (模板编号, 项目编码, 项目名称, 单位, 标准) VAL
 INSERT INTO pjlx (票据代码, 票据名称) VALUES ('01', '非税收入票据'), ('02', '资金往来结算票据');
 INSERT INTO jldw (计量单位) VALUES ('份'), ('人'), ('次'), ('件');
 INSERT INTO lrcz (临时列名, 临时项目, 备注) VALUES ('DWBM', '000001', '默认值');
+-- pj1: the one header row of 收据 and 收费票据 (their 姓名 boxes are bound to it; 001 writes Rows[0]).
+INSERT INTO pj1 DEFAULT VALUES;

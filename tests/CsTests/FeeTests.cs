@@ -107,16 +107,15 @@ public static class FeeTests
         Click(f, "Button1");
         Equal(3, T("pj2").DataRows.Count);
         Check(!T("pj2").HasChanges(), "lines saved");
-        T("pj1").AddNew();
+        C(f, "TextBox1").Value = "张三";
         f.Close();
-        Check(!T("pj1").HasChanges(), "pj1 saved on close");
+        Check(!T("pj1").HasChanges() && (string)T("pj1").DataRows[0]["姓名"] == "张三", "the typed name saved on close");
     }
 
     [Test] public static void H4_PickStudents()
     {
         OpenProject();
         Students();
-        T("pj1").AddNew();
         var f = Open("选择学生");
         ((WF.TreeView)C(f, "TreeView1")).ClickNode("小班");
         WF.ListView lv = C(f, "ListView1");

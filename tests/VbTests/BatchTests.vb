@@ -126,6 +126,8 @@ Public Class BatchTests
         Forms("zjwl_DY").Open()
         R.Ctl("zjwl_DY", "0206Y").Value = "77"
         Equal("77", R.Ctl("zjwl_DY", "0208Y").Value, "Y copied")
+        R.Ctl("zjwl_DY", "0209Y").Value = "88"
+        Equal("88", R.Ctl("zjwl_DY", "0210Y").Value, "0209Y copied")
         R.Ctl("zjwl_DY", "chb0211").Checked = True
         Answer(DialogResult.OK)
         R.Click("zjwl_DY", "bc")

@@ -78,6 +78,10 @@ Public Class StockTests
         Click(f, "Button2")
         Check(DataTables("pjlyjl").Find("起始号 = '300'") Is Nothing, "batch 300 deleted")
         Equal(2, DataTables("pjrk").DataRows.Count, "its bills deleted with it")
+        Dim b = DataTables("pjlyjl").Find("起始号 = '400'"), bills = b.GetChildRows("pjrk")
+        bills(0)("开具单位") = "某单位" : bills(0)("金额") = 50 ' issued, as 002's saves write it
+        bills(1)("作废") = True : bills(1)("作废日期") = Date.Today ' voided, as 005 writes it
+        Equal("1 1 0 1 50", String.Join(" ", b("开票张数"), b("作废张数"), b("未开张数"), b("正常张数"), b("正常金额")), "the batch's counts")
         Answer(DialogResult.OK)
         Click(f, "Button4")
         Equal("有未保存的数据,请保存或者删除后再退出", LastMessage)

@@ -74,11 +74,10 @@ Namespace Foxtable
         Private Sub ListChanged(sender As Object, e As EventArgs)
             UpdateTotals()
             ' A row the code added while the filter hid it becomes current once its values show it.
-            If _added IsNot Nothing AndAlso IndexOf(_added) >= 0 Then
-                Dim r = _added
-                _added = Nothing
-                Position = IndexOf(r)
-            End If
+            Dim p = If(_added Is Nothing, -1, IndexOf(_added))
+            If p < 0 Then Return
+            _added = Nothing
+            Position = p
         End Sub
 
         ''' <summary>PositionChanged fires when the position or the row at it changes (not on edits).</summary>

@@ -11,10 +11,6 @@ Public Class MaintenanceTests
         End Using
     End Function
 
-    Private Shared Sub KeyDown(c As Control, key As Keys)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {New KeyEventArgs(key)})
-    End Sub
-
     <Test> Public Sub G1_Payers()
         Dim folder = OpenProject()
         Dim wb As New HSSFWorkbook()
@@ -69,7 +65,7 @@ Public Class MaintenanceTests
         Equal(n, Tables("jldw").Rows.Count)
         Dim k = Open("收款项目")
         Dim n0 = Tables("skxm").Rows.Count
-        KeyDown(Tables("收款项目_Table1").Grid, Keys.Down)
+        Raise(Tables("收款项目_Table1").Grid, "OnKeyDown", New KeyEventArgs(Keys.Down))
         Equal(n0 + 1, Tables("skxm").Rows.Count, "the user adds an item")
         Answer(DialogResult.OK)
         Click(k, "Button1")
@@ -79,7 +75,7 @@ Public Class MaintenanceTests
         Click(k, "Button1")
         Equal(DataRowState.Unchanged, DataTables("skxm").Find("收款项目 = '学费收入'").RowState, "item saved")
         Dim m = DataTables("sfxm").DataRows.Count
-        KeyDown(Open("收费项目列表").Controls("收费项目列表_table1").Grid, Keys.Down)
+        Raise(Open("收费项目列表").Controls("收费项目列表_table1").Grid, "OnKeyDown", New KeyEventArgs(Keys.Down))
         Equal(m + 1, DataTables("sfxm").DataRows.Count, "the user adds a fee item")
         Dim p = Open("领用人维护")
         Click(p, "Button1")
@@ -99,7 +95,7 @@ Public Class MaintenanceTests
         Dim t4 = Tables("默认信息维护_table4")
         Answer("李出纳")
         Click(d, "Button4")
-        GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(t4.Grid, {EventArgs.Empty})
+        Raise(t4.Grid, "OnEnter", EventArgs.Empty)
         t4.Position = t4.FindRow("临时项目 = '李出纳'")
         Click(d, "Button5")
         t4.Position = t4.FindRow("临时项目 = '孙会计'")

@@ -11,8 +11,12 @@ Public Module FB
 
     ''' <summary>Raises the WinForms Click of a control as the user's click does (also on a tab page not shown).</summary>
     Public Sub Click(f As WF.Form, name As String)
-        Dim c = CType(f.Controls(name).BaseControl, Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})
+        Raise(CType(f.Controls(name).BaseControl, Control), "OnClick", EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Raises a WinForms event of a control through its On method ("OnClick", "OnKeyDown", "OnEnter").</summary>
+    Public Sub Raise(c As Control, onMethod As String, e As EventArgs)
+        GetType(Control).GetMethod(onMethod, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {e})
     End Sub
 
     Public Sub SetValues(f As WF.Form, ParamArray nameValues As Object())

@@ -677,9 +677,9 @@ Namespace Foxtable
                 If value Is _main OrElse _switching Then Return
                 _switching = True
                 Try
+                    Host.Fire("Project", "MainTableChanging", New MaintableChangingEventArgs())
                     _main = value
                     MainWindow.ShowPage(value)
-                    Host.Fire("Project", "MainTableChanging", New MaintableChangingEventArgs())
                     Host.Fire("Project", "MainTableChanged", EventArgs.Empty)
                 Finally
                     _switching = False

@@ -120,7 +120,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AAwW0yq7i1LbkH7TI(ByVal e As Foxtable.ControlEventArgs)
-        If OO_00oOO.Tables("zjwl1").Current.DataRow.Locked = True Then
+        If OO_00oOO.Tables("zjwl1").Current IsNot Nothing AndAlso OO_00oOO.Tables("zjwl1").Current.DataRow.Locked = True Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         End If
     End Sub
@@ -177,8 +177,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AEbi9KoKTA88jB4ri(ByVal e As Foxtable.FormEventArgs)
-        ' Only the current table is checked for unsaved changes.
-        If OO_00oOO.CurrentTable.DataTable.HasChanges Then
+        ' Only the table of this form's grid is checked for unsaved changes.
+        If OO_00oOO.Tables(e.Form.Name & "_Table1").DataTable.HasChanges Then
             MessageBox.Show("有未保存的数据,请先保存再退出", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
             e.Cancel = True '不允许退出 
         End If
@@ -240,7 +240,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AVp5jExAJoO2jJfbW(ByVal e As Foxtable.ControlEventArgs)
-        If OO_00oOO.Tables("fssr1").Current.DataRow.Locked = True Then
+        If OO_00oOO.Tables("fssr1").Current IsNot Nothing AndAlso OO_00oOO.Tables("fssr1").Current.DataRow.Locked = True Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         End If
     End Sub

@@ -98,7 +98,7 @@ Partial Public Module UserCode
 
 	Public Sub AlEGbKps0LBhVXaMB(ByVal e As Foxtable.ControlEventArgs)
 		' Only informs the user and does not cancel the event, so the action still proceeds.
-		If Tables("zjwl1").Current.DataRow.Locked=True Then
+		If Tables("zjwl1").Current IsNot Nothing AndAlso Tables("zjwl1").Current.DataRow.Locked=True Then
 			MessageBox.Show( "当前单据已经保存,如要修改单击修改按钮", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information )		
 		End If
 	End Sub
@@ -123,7 +123,7 @@ Partial Public Module UserCode
 	End Sub
 
 	Public Sub AaJKofklKF4mqEr7U(ByVal e As Foxtable.ControlEventArgs)
-		If Tables("fssr1").Current.DataRow.Locked=True Then
+		If Tables("fssr1").Current IsNot Nothing AndAlso Tables("fssr1").Current.DataRow.Locked=True Then
 			MessageBox.Show( "当前单据已经保存,如要修改单击修改按钮", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information )		
 		End If
 	End Sub

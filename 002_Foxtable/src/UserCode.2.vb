@@ -152,9 +152,10 @@ Partial Public Module UserCode
                             Row_Newfsmb.Item("标准") = row_fsmb_2.Item("标准")
                         Next
                     Else
-                        ' The new master row has already been added. Returning here also skips the
-                        ' button states and the automatic number below.
+                        ' The new master row has already been added: it is deleted again before
+                        ' returning, so no bill without number or add-mode buttons stays behind.
                         MessageBox.Show("未设置默认模板,请到模板功能下设置默认模板", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        OO_00oOO.Tables("fssr1").Current.Delete()
                         Return
                     End If
                 ElseIf Drow_fsmbzj.Item("F_val") = "N" Then

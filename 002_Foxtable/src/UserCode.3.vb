@@ -119,7 +119,7 @@ Partial Module UserCode
         For Each row As Row In Tables("zjwl1.zjwl2").Rows
             ' A single detail row missing 收款项目 or 金额 blocks the whole save.
             If row.IsNull("收款项目") OrElse row.IsNull("金额") Then
-                Tables("zjwl1.zjwl2").Position = CurrentTable.Position
+                Tables("zjwl1.zjwl2").Position = Tables("zjwl1.zjwl2").FindRow(row.DataRow)
                 MessageBox.Show("数据分录不完整,请输入完整或者将其删除!", Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
@@ -202,7 +202,7 @@ Partial Module UserCode
     End Sub
 
     Public Sub A6LsJLLtYiaiygiUO(ByVal e As Foxtable.ControlEventArgs)
-        If Tables("fssr1").Current.DataRow.Locked Then
+        If Tables("fssr1").Current IsNot Nothing AndAlso Tables("fssr1").Current.DataRow.Locked Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub
@@ -265,7 +265,7 @@ Partial Module UserCode
         max = DataTables("fsmb1").Compute("max(模板编号)")
         If max > 0 Then
             Dim dr As Row
-            Tables("fsmb1").Position = max
+            Tables("fsmb1").Position = Tables("fsmb1").FindRow("模板编号 = " & max)
             dr = Tables("fsmb1").Current
             e.Form.Controls("TextBox1").value = dr.item("模板编号")
             e.Form.Controls("TextBox2").value = dr.item("模板名称")
@@ -274,7 +274,7 @@ Partial Module UserCode
 
     Public Sub ApuYJbq8a9hqDxx8E(ByVal e As Foxtable.FormEventArgs)
         '退出录入单据前判断是否已经保存的事件
-        If Tables("fsmb1").Current.DataRow.RowState <> DataRowState.Unchanged Then
+        If Tables("fsmb1").Current IsNot Nothing AndAlso Tables("fsmb1").Current.DataRow.RowState <> DataRowState.Unchanged Then
             MessageBox.Show("请先<保存>数据后再退出!", Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             ' Cancelling keeps the form open while the current template is unsaved.
             e.Cancel = True

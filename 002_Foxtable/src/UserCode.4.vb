@@ -62,7 +62,7 @@ Partial Public Module UserCode
         If count = 0 Then
             MessageBox.Show("未选择交款人,请重新选择!", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
-        ElseIf count >= 100 Then
+        ElseIf count > 100 Then
             MessageBox.Show("为保证系统的稳定性,选择的人数不得超过100人!", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If
@@ -94,7 +94,7 @@ Partial Public Module UserCode
 
     Public Sub AsROzyvl4NVgebq2W(ByVal e As Foxtable.ControlEventArgs)
         ' This only warns; it does not stop editing of a locked row.
-        If Tables("fssr1").Current.DataRow.Locked Then
+        If Tables("fssr1").Current IsNot Nothing AndAlso Tables("fssr1").Current.DataRow.Locked Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub

@@ -84,8 +84,9 @@ Partial Public Module UserCode
         For Each pjhtmp As String In pjh '开始逐个判断票据是否已经开具
 
             ' strtmp lists every category 01 receipt number that is neither issued nor voided. Any
-            ' selected number outside it stops the whole batch before anything is written.
-            If strtmp.Contains(pjhtmp) = False Then
+            ' selected number outside it stops the whole batch before anything is written; a
+            ' number is matched whole, between its "|" separators.
+            If ("|" & strtmp & "|").Contains("|" & pjhtmp & "|") = False Then
                 MessageBox.Show("当前批次票据已经开具,无须重复保存!", OO_00oOO.Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -339,7 +340,7 @@ Partial Public Module UserCode
 
     Public Sub Ax4gaDve9Etb7QeBv(ByVal e As Foxtable.ControlEventArgs)
         ' This only warns and does not stop the edit.
-        If OO_00oOO.Tables("fssr1").Current.DataRow.Locked = True Then
+        If OO_00oOO.Tables("fssr1").Current IsNot Nothing AndAlso OO_00oOO.Tables("fssr1").Current.DataRow.Locked = True Then
 
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", OO_00oOO.Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
 

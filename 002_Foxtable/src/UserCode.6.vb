@@ -413,6 +413,10 @@ Public Module UserCode
         Else
             If System.Windows.Forms.MessageBox.Show("单据删除后,此号码会被释放,确认删除本张单据吗?", Vars("rjmc"), System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes Then
                 Tables("fssr1").Current.Locked = False      '解锁主单数据
+                For Each row As Foxtable.DataRow In Tables("fssr1").Current.DataRow.GetChildRows("fssr2")
+                    row.Locked = False
+                    row.Delete()
+                Next
                 Tables("fssr1").Current.Delete()
                 If Not com Is Nothing Then
                     com.Item("已开否") = False

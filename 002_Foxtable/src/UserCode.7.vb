@@ -24,9 +24,9 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub ADqjzhVPvvkEUJiQi(ByVal e As Foxtable.FormEventArgs) '关闭前
-        ' Checks CurrentTable, not a table tied to this form; setting Cancel keeps the form open
-        ' until changes are saved.
-        If CurrentTable.DataTable.HasChanges Then
+        ' Checks the table of this form's grid; setting Cancel keeps the form open until changes
+        ' are saved.
+        If Tables(e.Form.Name & "_Table1").DataTable.HasChanges Then
             MessageBox.Show("有未保存的数据,请先保存再退出", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             e.Cancel = True
         End If

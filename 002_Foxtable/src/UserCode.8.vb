@@ -403,7 +403,7 @@ Partial Public Module UserCode
     '使用"Alt+←"可以返回原来的位置
     Sub APan8YKZdDVCUSbdw(ByVal e As Foxtable.ControlEventArgs)
         ' This only warns. The event is not cancelled.
-        If Foxtable.Tables("zjwl1").Current.DataRow.Locked Then
+        If Foxtable.Tables("zjwl1").Current IsNot Nothing AndAlso Foxtable.Tables("zjwl1").Current.DataRow.Locked Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", Foxtable.Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
     End Sub

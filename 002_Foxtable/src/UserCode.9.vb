@@ -85,7 +85,7 @@ Partial Public Module UserCode
         Public Sub AzvB0yK5rXLXcMICS(ByVal e As Foxtable.ControlEventArgs)
 
              ' This only warns; the lock on a saved slip is left as it is.
-             If OO_00oOO.Tables("zjwl1").Current.DataRow.Locked = True Then
+             If OO_00oOO.Tables("zjwl1").Current IsNot Nothing AndAlso OO_00oOO.Tables("zjwl1").Current.DataRow.Locked = True Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -144,8 +144,8 @@ Partial Public Module UserCode
 
             Dim zj As System.Collections.Generic.List(Of DataRow)
             Dim row As Foxtable.DataRow
-            ' When del_shenhedj is False, audited slips cannot be deleted and child lines are
-            ' removed explicitly. The other branch deletes only the header row.
+            ' When del_shenhedj is False, audited slips cannot be deleted. Both branches unlock and
+            ' delete the child lines before the header row.
             If OO_00oOO.Vars("del_shenhedj") = False Then
                 If OO_00oOO.Tables("zjwl1").Current.Item("审核") = True Then
                     MessageBox.Show("此单据已经审核不允许删除", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -185,6 +185,10 @@ Partial Public Module UserCode
             Else
                 If MessageBox.Show("确认删除本张单据吗?", OO_00oOO.Vars("rjmc"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                     OO_00oOO.Tables("zjwl1").Current.Locked = False
+                    For Each row In OO_00oOO.Tables("zjwl1").Current.DataRow.GetChildRows("zjwl2")
+                        row.Locked = False
+                        row.Delete()
+                    Next
                     OO_00oOO.Tables("zjwl1").Current.Delete()
                     If row1 IsNot Nothing Then
                         row1.Item("已开否") = False
@@ -193,12 +197,11 @@ Partial Public Module UserCode
                         row1.Item("金额") = Nothing
                         row1.Item("作废") = False
                         row1.Item("作废日期") = Nothing
-                        ' In this branch the three saves run only when a matching receipt row was
-                        ' found.
-                        OO_00oOO.DataTables("zjwl1").Save()
-                        OO_00oOO.DataTables("zjwl2").Save
-                        OO_00oOO.DataTables("pjrk").Save()
                     End If
+                    ' The three saves run whether or not a matching receipt row was found.
+                    OO_00oOO.DataTables("zjwl1").Save()
+                    OO_00oOO.DataTables("zjwl2").Save
+                    OO_00oOO.DataTables("pjrk").Save()
                 Else
                     e.Cancel = True
                 End If
@@ -216,7 +219,7 @@ Partial Public Module UserCode
 
         Public Sub ARHrseATXRZlss3Zu(ByVal e As Foxtable.ControlEventArgs)
 
-            If OO_00oOO.Tables("zjwl1").Current.DataRow.Locked = True Then
+            If OO_00oOO.Tables("zjwl1").Current IsNot Nothing AndAlso OO_00oOO.Tables("zjwl1").Current.DataRow.Locked = True Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -246,7 +249,7 @@ Partial Public Module UserCode
 
         Public Sub AbDHtVhJaEsbirCmO(ByVal e As Foxtable.ControlEventArgs)
 
-            If OO_00oOO.Tables("fssr1").Current.DataRow.Locked = True Then
+            If OO_00oOO.Tables("fssr1").Current IsNot Nothing AndAlso OO_00oOO.Tables("fssr1").Current.DataRow.Locked = True Then
             MessageBox.Show("当前单据已经保存,如要修改单击修改按钮", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 

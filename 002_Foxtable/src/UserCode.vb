@@ -172,16 +172,14 @@ Partial Public Module UserCode
         '读取函数控件设置表
         Dim ctl As Foxtable.DataRow = DataTables("lsconf").Find("f_vkey ='jkrtjms'")
         Dim strs As String, strs2 As String
-        If ctl IsNot Nothing Then
-            ' jkrtjms = "N" checks the payer in ComboBox1; any other value checks DropBox2
-            ' instead.
-            If ctl.Item("F_VAL") = "N" Then
-                strs = "ComboBox1,ComboBox2,ComboBox3,ComboBox6,DateTimePicker1"
-                strs2 = "缴款人,单据编号,单位编码,复核人,日期"
-            Else
-                strs = "DropBox2,ComboBox2,ComboBox3,ComboBox6,DateTimePicker1"
-                strs2 = "交款人,单据编号,单位编码,复核人,日期"
-            End If
+        ' jkrtjms = "N" checks the payer in ComboBox1; any other value, or no jkrtjms row, checks
+        ' DropBox2 instead.
+        If ctl IsNot Nothing AndAlso ctl.Item("F_VAL") = "N" Then
+            strs = "ComboBox1,ComboBox2,ComboBox3,ComboBox6,DateTimePicker1"
+            strs2 = "缴款人,单据编号,单位编码,复核人,日期"
+        Else
+            strs = "DropBox2,ComboBox2,ComboBox3,ComboBox6,DateTimePicker1"
+            strs2 = "交款人,单据编号,单位编码,复核人,日期"
         End If
         ' Both lists pair by position: the nth control is reported with the nth label.
         Dim str() As String = strs.Split(",")
@@ -201,7 +199,7 @@ Partial Public Module UserCode
         '如果录入的分录里面 有项目编码、项目名称、金额为空 的,提示请完整
         For Each r As Row In Tables("fssr1.fssr2").Rows
             If r.IsNull("项目编码") OrElse r.IsNull("项目名称") OrElse r.IsNull("金额") Then
-                Tables("fssr1.fssr2").Position = CurrentTable.Position
+                Tables("fssr1.fssr2").Position = Tables("fssr1.fssr2").FindRow(r.DataRow)
                 MessageBox.Show("数据分录不完整,请输入完整或者将其删除!", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End If
@@ -240,6 +238,7 @@ Partial Public Module UserCode
                     dr1("开具单位") = ""
                     dr1("开票日期") = Nothing
                     dr1("金额") = Nothing
+                    DataTables("pjrk").Save()
                 End If
                 Dim pjdr As Foxtable.DataRow = DataTables("pjrk").Find("票据号 ='" & cb1.Value & "'")
                 If pjdr IsNot Nothing Then

@@ -52,8 +52,8 @@ Public Sub InitializeConfig() '初始化
     Vars("rjmc") = DataTables("lsconf").Find("f_vkey='rjmc'")("F_VAL")
 End Sub
 ''' <summary>
-''' For non-developers, switching to zjwl1 or fssr1 sends them to the main form instead. Developers
-''' keep the normal table view.
+''' Raised before the switch, so MainTable is still the table left: for non-developers, leaving
+''' zjwl1 or fssr1 sends them to the main form at that table. Developers keep the normal table view.
 ''' </summary>
 Public Sub MainTableChanging(ByVal e As Foxtable.MaintableChangingEventArgs)
     If User.Type <> UserTypeEnum.Developer Then
@@ -88,14 +88,15 @@ Public Sub MainTableChanged()
                 Vars("djbh1") = Tables("zjwl1").Current.Item("编号")
             End If
             Forms("main").OpenTo("zjwl1", Int32.MaxValue)
-            DataTables("zjwl1").ResumeRedraw()
         ElseIf MainTable.Name = "fssr1" Then
             If Tables("fssr1").Current IsNot Nothing Then
                 Vars("djbh") = Tables("fssr1").Current.Item("编号")
             End If
             Forms("main").OpenTo("fssr1", Int32.MaxValue)
-            DataTables("fssr1").ResumeRedraw()
         End If
+        ' MainTableChanging stopped the table switched away from, which MainTable no longer names.
+        DataTables("zjwl1").ResumeRedraw()
+        DataTables("fssr1").ResumeRedraw()
     End If
 End Sub
 Public Sub SystemIdle()

@@ -545,6 +545,7 @@ CF:
                 If i = 1 Then
                     Result = ConvertThousand(thousand)
                 Else
+                    TempStr = ""
                     If TempValue > 0 Then
                         TempStr = ConvertThousand(thousand) & Units(i - 2)
                     End If
@@ -590,7 +591,7 @@ CF:
                 ' PadLeft to width h yields exactly h copies of 零.
                 Result = Result & "零".PadLeft(h, "零"c)
             End If
-            Result = Result & CUNUM(CInt(xiaoshu))
+            If h < xiaoshu.Length Then Result = Result & CUNUM(CInt(xiaoshu))
 
         End If
         Return Result

@@ -33,7 +33,7 @@ Public Module UserCode
     End Sub
 
     Public Sub DataColChanged(ByVal e As DataColEventArgs)
-        Dim Biaozhun As Integer
+        Dim Biaozhun As Double
         Dim configR As DataRow = DataTables("lsconf").Find("f_vkey='jsje'", "", 0)
 
         If Not configR Is Nothing Then

@@ -62,6 +62,14 @@ Public Class BatchTests
         Check(f IsNot Nothing AndAlso "钱二" = CStr(f("交款人")) AndAlso f.IsNull("分组一"), "receipt 0008, no groups")
         R.Click("录入_批量", "dy")
         Equal(2, Tables("批量打印_Table1").Rows.Count, "the batch to print")
+        R.Stock("01", "1", "10")
+        R.Ctl("录入_批量", "TextBox1").Value = "周八,"
+        R.Ctl("录入_批量", "TextBox3").Value = "1,"
+        For Each said In {"1张票据保存成功!", "当前批次票据已经开具,无须重复保存!"}
+            Answer(DialogResult.OK)
+            R.Click("录入_批量", "bc")
+            Equal(said, LastMessage, "bill 1 issued once, 10 still free")
+        Next
     End Sub
 
     <Test> Public Sub E2_BatchPrint()

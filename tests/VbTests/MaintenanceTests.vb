@@ -4,7 +4,7 @@ Imports System.IO
 Imports NPOI.HSSF.UserModel
 
 Public Class MaintenanceTests
-    Private Shared Function Db(folder As String, sql As String) As Object
+    Friend Shared Function Db(folder As String, sql As String) As Object
         Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(folder, "data", "fsdata.mdb"))
             c.Open()
             Return New Mono.Data.Sqlite.SqliteCommand(sql, c).ExecuteScalar()
@@ -128,7 +128,15 @@ Public Class MaintenanceTests
         Answer(DialogResult.Yes)
         Click(f, "Button2")
         Check(DataTables("fsmb1").Find("模板名称 = '学费模板'") Is Nothing AndAlso DataTables("fsmb2").Find("模板编号 = 2") Is Nothing, "deleted")
+        Answer(DialogResult.Yes)
+        Click(f, "Button2")
         DataTables("fsmb1").Save()
+        f.Close()
+        Check(Not f.Opened, "closed with no template left")
+        f = Open("模板设置")
+        Answer("学费模板")
+        Click(f, "Button1")
+        Equal("01", f.Controls("TextBox1").Value, "the first template")
     End Sub
 
     <Test> Public Sub G4_Settings()

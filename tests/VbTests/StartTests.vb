@@ -89,6 +89,8 @@ Public Class StartTests
         Check(Forms("main").Opened, "a plain user is sent to main")
         Equal("0000009", Vars("djbh1"))
         Equal("zjwl1", All(MainWindow.Window).OfType(Of TabControl)().First().SelectedTab.Name, "the window shows the main table's page")
+        Dim redraw = GetType(Foxtable.DataTable).GetField("_redraw", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Equal(0, redraw.GetValue(DataTables("fssr1")), "fssr1, left, redraws again")
         Forms("main").Close()
         User.Type = UserTypeEnum.Developer
         Try

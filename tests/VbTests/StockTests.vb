@@ -143,5 +143,10 @@ Public Class StockTests
         Answer(DialogResult.OK)
         Click(u, "Button2")
         Check(DataTables("dwzd").Find("单位名称 = '第一中学'").RowState = DataRowState.Unchanged, "unit saved")
+        Click(u, "Button1")
+        SetValues(u, "TextBox5", "第二中学")
+        Answer(DialogResult.OK)
+        u.Close()
+        Check(u.Opened, "closing with the unit unsaved refused")
     End Sub
 End Class

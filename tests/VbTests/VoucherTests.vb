@@ -82,10 +82,11 @@ Public Class VoucherTests
     End Sub
 
     <Test> Public Sub C2_BrowseFind()
-        OpenProject()
+        Dim folder = OpenProject()
+        Forms("ZJWL_录入").Open()
+        R.RaiseClick(R.Ctl("ZJWL_录入", "ComboBox1"))
         Voucher("1001", "甲")
         Voucher("1002", "乙")
-        Forms("ZJWL_录入").Open()
         Tables("zjwl1").Position = 1
         Answer(DialogResult.OK)
         R.Click("ZJWL_录入", "xx")
@@ -101,6 +102,15 @@ Public Class VoucherTests
         R.Click("zjwl_查找单据", "dw")
         Equal("1002", Tables("zjwl1").Current("编号"), "found voucher")
         Check(Not Forms("zjwl_查找单据").Opened, "finder closed")
+        Dim l = DataTables("zjwl2").AddNew()
+        l("内码") = Tables("zjwl1").Current("内码") : l("金额") = 5
+        l.Locked = True
+        DataTables("zjwl2").Save()
+        Answer(DialogResult.OK, DialogResult.Yes)
+        R.Ctl("ZJWL_录入", "ComboBox2").RaiseKeyDown(Keys.F12)
+        R.Click("ZJWL_录入", "scdj")
+        Equal(1L, MaintenanceTests.Db(folder, "select count(*) from zjwl1"), "voucher 1002, no bill of its number, deleted and saved")
+        Equal(0L, MaintenanceTests.Db(folder, "select count(*) from zjwl2"), "its saved line too")
     End Sub
 
     <Test> Public Sub C3_Query()

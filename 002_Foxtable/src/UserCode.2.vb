@@ -47,8 +47,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AtUpgDjxKvPAmonUc(ByVal e As Foxtable.FormEventArgs) ' Form 的 Closing 事件
-        ' Only the current table is checked for unsaved changes.
-        If OO_00oOO.CurrentTable.DataTable.HasChanges Then
+        ' Only the table of this form's grid is checked for unsaved changes.
+        If OO_00oOO.Tables(e.Form.Name & "_Table1").DataTable.HasChanges Then
             MessageBox.Show("有未保存的数据,请先保存再退出", OO_00oOO.Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Information)
             e.Cancel = True
         End If

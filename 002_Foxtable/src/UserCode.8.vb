@@ -47,7 +47,7 @@ Partial Public Module UserCode
     '使用"Alt+←"可以返回原来的位置
     Sub A1ZKKNTPGvSLzoo5h(ByVal e As Foxtable.FormEventArgs)
         '判断是否有更改,如有更改应该先保存再关闭
-        If Foxtable.CurrentTable.DataTable.HasChanges Then
+        If Foxtable.Tables(e.Form.Name & "_Table1").DataTable.HasChanges Then
             ' This is the same unsaved-data guard used on other forms.
             MessageBox.Show("有未保存的数据,请保存或者删除后再退出!", Foxtable.Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Error)
             e.Cancel = True

@@ -68,6 +68,9 @@ Public Class MaintenanceTests
         Raise(Tables("收款项目_Table1").Grid, "OnKeyDown", New KeyEventArgs(Keys.Down))
         Equal(n0 + 1, Tables("skxm").Rows.Count, "the user adds an item")
         Answer(DialogResult.OK)
+        k.Close()
+        Check(k.Opened, "closing with the item unsaved refused")
+        Answer(DialogResult.OK)
         Click(k, "Button1")
         Equal("请输入项目", LastMessage)
         SetValues(k, "TextBox5", "学费收入")
@@ -84,6 +87,9 @@ Public Class MaintenanceTests
         Equal("请选择人员所属组", LastMessage)
         Dim r = Tables("领用人维护_Table1").Current
         r("分组") = "财务" : r("姓名") = "钱七" : r("性别") = "女"
+        Answer(DialogResult.OK)
+        p.Close()
+        Check(p.Opened, "closing with the agent unsaved refused")
         Answer(DialogResult.OK)
         Click(p, "Button2")
         Equal(DataRowState.Unchanged, r.DataRow.RowState, "agent saved")

@@ -70,7 +70,7 @@ Partial Public Module UserCode
 
     Public Sub A67Yb5rQTeK3Ztw7g(ByVal e As Foxtable.FormEventArgs) ' Form 的 Load 事件
         Dim tab As Foxtable.WinForm.TabControl = e.Form.Controls("TabControl1")
-        CType(tab.BaseControl, C1.Win.C1Command.C1DockingTab).VisualStyle = 5
+        CType(tab.BaseControl, C1.Win.C1Command.C1DockingTab).VisualStyle = C1.Win.C1Command.VisualStyle.Office2010Blue
         Dim treev1 As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
         treev1.BuildTree("jkrwh", "分组一|分组二", "", "分组一,分组二")
         ' The inserted node goes at index 0, so "显示所有" appears above the built groups.

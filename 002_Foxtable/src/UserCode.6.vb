@@ -85,7 +85,7 @@ Public Module UserCode
             Exit Sub
         End If
 
-        Forms("zjwl_查找单据").Show(2147483647, 2147483647)
+        Forms("zjwl_查找单据").Show(Integer.MaxValue, Integer.MaxValue)
 
     End Sub
 

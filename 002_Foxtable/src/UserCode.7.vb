@@ -10,9 +10,9 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        ' 2 is DataRowState.Unchanged, so an added, modified or deleted current row blocks the
-        ' move, not only new or deleted ones.
-        If Tables("fssr1").Current.DataRow.RowState <> 2 Then
+        ' Any state but Unchanged blocks the move: an added, modified or deleted current row, not
+        ' only new or deleted ones.
+        If Tables("fssr1").Current.DataRow.RowState <> DataRowState.Unchanged Then
             '当前行处于新行或删除状态时不允许定位
             MessageBox.Show("当前单据未保存,请保存后再操作", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Error)
         ElseIf Tables("fssr1").Position = 0 Then

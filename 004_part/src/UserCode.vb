@@ -52,33 +52,33 @@ Public Module UserCode
         ' case.
         Select Case sender.SelectedItems(0).Text
             Case "非税收入单开具"
-                Forms("录入").Show(2147483647, 2147483647)
+                Forms("录入").Show(Integer.MaxValue, Integer.MaxValue)
             Case "资金往来单开具"
-                Forms("ZJWL_录入").Show(2147483647, 2147483647)
+                Forms("ZJWL_录入").Show(Integer.MaxValue, Integer.MaxValue)
             Case "票据入库管理"
-                Forms("票据入库列表").Show(2147483647, 2147483647)
+                Forms("票据入库列表").Show(Integer.MaxValue, Integer.MaxValue)
             Case "非税单据"
-                Forms("fssr_DY").Show(2147483647, 2147483647)
+                Forms("fssr_DY").Show(Integer.MaxValue, Integer.MaxValue)
             Case "资金往来"
-                Forms("zjwl_DY").Show(2147483647, 2147483647)
+                Forms("zjwl_DY").Show(Integer.MaxValue, Integer.MaxValue)
             Case "非税单据查询"
-                Forms("FS_查询").Show(2147483647, 2147483647)
+                Forms("FS_查询").Show(Integer.MaxValue, Integer.MaxValue)
             Case "资金往来查询"
-                Forms("wl_查询").Show(2147483647, 2147483647)
+                Forms("wl_查询").Show(Integer.MaxValue, Integer.MaxValue)
             Case "系统设置"
-                Forms("参数配置").Show(2147483647, 2147483647)
+                Forms("参数配置").Show(Integer.MaxValue, Integer.MaxValue)
             Case "交款人维护"
-                Forms("交款人_学校模式").Open(2147483647, 2147483647)
+                Forms("交款人_学校模式").Open(Integer.MaxValue, Integer.MaxValue)
             Case "收费项目维护"
-                Forms("收费项目列表").Open(2147483647, 2147483647)
+                Forms("收费项目列表").Open(Integer.MaxValue, Integer.MaxValue)
             Case "计量单位维护"
-                Forms("计量单位维护").Open(2147483647, 2147483647)
+                Forms("计量单位维护").Open(Integer.MaxValue, Integer.MaxValue)
             Case "开票默认信息维护"
-                Forms("默认信息维护").Open(2147483647, 2147483647)
+                Forms("默认信息维护").Open(Integer.MaxValue, Integer.MaxValue)
             Case "收款摘要维护"
-                Forms("收款项目").Open(2147483647, 2147483647)
+                Forms("收款项目").Open(Integer.MaxValue, Integer.MaxValue)
             Case "程序注册"
-                Forms("程序注册").Open(2147483647, 2147483647)
+                Forms("程序注册").Open(Integer.MaxValue, Integer.MaxValue)
             Case "联系QQ"
                 Dim p As New Foxtable.Process
                 p.File = "tencent://message/?uin=10001000"
@@ -88,19 +88,19 @@ Public Module UserCode
                 p1.File = "http://www.vendor.example"
                 p1.Start()
             Case "非税票据批量打印"
-                Forms("批量打印").Open(2147483647, 2147483647)
+                Forms("批量打印").Open(Integer.MaxValue, Integer.MaxValue)
             Case "非税票据不存档打印"
-                Forms("不存档打印").Open(2147483647, 2147483647)
+                Forms("不存档打印").Open(Integer.MaxValue, Integer.MaxValue)
             Case "非税票据批量存档开具"
-                Forms("录入_批量").Open(2147483647, 2147483647)
+                Forms("录入_批量").Open(Integer.MaxValue, Integer.MaxValue)
             Case "非税票据模板维护"
-                Forms("模板设置").Open(2147483647, 2147483647)
+                Forms("模板设置").Open(Integer.MaxValue, Integer.MaxValue)
             Case "领用人员维护"
-                Forms("领用人维护").Open(2147483647, 2147483647)
+                Forms("领用人维护").Open(Integer.MaxValue, Integer.MaxValue)
             Case "领用人统计"
-                Forms("FS_经办人统计").Open(2147483647, 2147483647)
+                Forms("FS_经办人统计").Open(Integer.MaxValue, Integer.MaxValue)
             Case "交款人统计"
-                Forms("FS_交款人统计").Open(2147483647, 2147483647)
+                Forms("FS_交款人统计").Open(Integer.MaxValue, Integer.MaxValue)
             ' Any text not listed, including an empty one, shows the not-open message.
             Case Else
                 MessageBox.Show("此功能未开放....Waiting~")

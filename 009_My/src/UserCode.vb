@@ -13,7 +13,7 @@ Public Module UserCode
     End Sub
 
     Public Sub BeforeShowContextMenu(ByVal e As BeforeShowContextMenuEventArgs)
-        If User.Type <> 0 Then
+        If User.Type <> UserTypeEnum.Developer Then
             e.ContextMenu = ContextMenus("modify")
         End If
     End Sub

@@ -627,11 +627,11 @@ public static void TopicLink_Click(TopicLinkEventArgs e)
 {
 
 //计算月份
-int lastdata;
+int lastday;
 DateTime firstday,endday;
-lastdata=System.DateTime.DaysInMonth(System.DateTime.Today.Year ,System.DateTime.Today.Month );
+lastday=System.DateTime.DaysInMonth(System.DateTime.Today.Year ,System.DateTime.Today.Month );
 firstday=new System.DateTime(System.DateTime.Today.Year,System.DateTime.Today.Month,1);
-endday=new System.DateTime(System.DateTime.Today.Year,System.DateTime.Today.Month,lastdata);
+endday=new System.DateTime(System.DateTime.Today.Year,System.DateTime.Today.Month,lastday);
 if("rtj"==e.Page.Name ){
     if (e.Link.Name=="fs_R")
     {
@@ -822,8 +822,8 @@ name.Style.FontSize=12f;
 name.Style.TextAlignHorz=C1.C1Preview.AlignHorzEnum.Left;
 name.Style.Spacing.Bottom=(C1.C1Preview.Unit)0;
 doc.Body.Children.Add(name);
-((C1.C1Preview.TableVectorCollection)rt.Rows).Count=4;
-((C1.C1Preview.TableVectorCollection)rt.Cols).Count=4;
+rt.Rows.Count=4;
+rt.Cols.Count=4;
 rt.Height=(C1.C1Preview.Unit)25;
 rt.Cols[0].Width=(C1.C1Preview.Unit)24;
 rt.Cols[1].Width=(C1.C1Preview.Unit)24;
@@ -902,8 +902,7 @@ exe.Start();
 
 public static void 增加收据行_Click(ControlEventArgs e)
 {
-Table tab3=Data.Tables["sj1"];
-tab3.AddNew();
+Data.Tables["sj1"].AddNew();
 }
 
 public static void 收费票据_AfterClose(FormEventArgs e)

@@ -86,8 +86,8 @@ Partial Public Module UserCode
         With tb1
             If .Value Is Nothing = False Then
                 ' A filter still holding Nothing compares as empty, so " AND " is added only after
-                ' an earlier clause. With Option Compare Text these are text comparisons, so the
-                ' bounds are lexical: '10' sorts before '9'.
+                ' an earlier clause. The bounds are quoted, so the filter compares them as text: '10'
+                ' sorts before '9'.
                 If filter > "" Then filter &= " AND "
                 filter &= "编号 <= '" & .Value & "'"
             End If

@@ -94,20 +94,20 @@ Partial Public Module UserCode
 
     ' 文本转换
     Sub ALlGLGnmJrBVPLcVT(ByVal e As Foxtable.ControlEventArgs)
-        Dim TextBox As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
+        Dim TextBox1 As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox1")
         Dim TextBox2 As Foxtable.WinForm.TextBox = e.Form.Controls("TextBox2")
         ' The count is only checked and shown once an end number has been typed.
         If TextBox2.Value > "" Then '即判断是否为空
             '弹出消息框,不满足则提示信息,终止
 
-            If Val(TextBox.Value) > Val(TextBox2.Value) Then
+            If Val(TextBox1.Value) > Val(TextBox2.Value) Then
 
                 MessageBox.Show("起始编号大于终止编号,请确认", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
 
             Else
                 ' The count includes both ends, so numbers 1001 to 1050 give 50 receipts.
-                e.Form.Controls("Label1").Text = "此次入库的单据数量是:" & Val(TextBox2.Value) - Val(TextBox.Value) + 1 & "张"
+                e.Form.Controls("Label1").Text = "此次入库的单据数量是:" & Val(TextBox2.Value) - Val(TextBox1.Value) + 1 & "张"
                 e.Form.Controls("Label1").Visible = True
 
             End If

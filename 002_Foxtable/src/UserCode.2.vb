@@ -295,7 +295,7 @@ Partial Public Module UserCode
             Return
         End If
 
-        Dim builder As New SQlCrossTableBuilder("查询统计", "fssr1")
+        Dim builder As New SQLCrossTableBuilder("查询统计", "fssr1")
         builder.ConnectionName = "fsdata"
         ' CheckBox4 switches both the filter and the column grouping to 审核日期, so the range and the
         ' year/month columns always refer to the same date.

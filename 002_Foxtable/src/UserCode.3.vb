@@ -217,7 +217,7 @@ Partial Module UserCode
     End Sub
 
     Public Sub AV6D9rbbr4gtHuovb(ByVal e As Foxtable.ControlEventArgs)
-        Dim id As Integer
+        Dim count As Integer
         ' The check runs only while the current row is unlocked, so a saved receipt showing its
         ' own number is not flagged.
         If Tables("fssr1").Current.Locked = False Then
@@ -225,10 +225,10 @@ Partial Module UserCode
             cmd.ConnectionName = "fsdata"
             cmd.CommandText = "select count(编号) from {fssr1} where [编号]=?"
             cmd.Parameters.Add("@编号", e.Sender.Value)
-            id = cmd.ExecuteScalar()
+            count = cmd.ExecuteScalar()
             ' A nonzero count means some fssr1 row already uses this number. The value is cleared
             ' and focus returns so another can be chosen.
-            If id <> 0 Then
+            If count <> 0 Then
                 MessageBox.Show("您选择的票据号已经开具或者作废,请重新选择!", Vars.Var("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 e.Sender.Value = Nothing
                 e.Sender.Select()

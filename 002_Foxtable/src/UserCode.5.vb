@@ -365,7 +365,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Dim sb As New SQlCrossTableBuilder("查询统计", "fssr1")
+        Dim sb As New SQLCrossTableBuilder("查询统计", "fssr1")
 
         sb.ConnectionName = "fsdata" '设置SQL数据库的连接名，连接名是在工程项目属性的“连接字符串”中设定的
         ' Voided receipts are left out, and both dates are inclusive.

@@ -234,10 +234,9 @@ Public Module UserCode
         Dim DateTimePicker1 As WinForm.DateTimePicker = e.Form.Controls("DateTimePicker1")
         Dim dateTimePicker2 As WinForm.DateTimePicker = e.Form.Controls("DateTimePicker2")
         Dim CheckBox4 As WinForm.CheckBox = e.Form.Controls("CheckBox4")
-        ' CheckBox3 holds the form's CheckBox1, which adds 经办人 under 经办人分组. CheckBox5 holds
-        ' CheckBox2, which adds month grouping.
-        Dim CheckBox3 As WinForm.CheckBox = e.Form.Controls("CheckBox1")
-        Dim CheckBox5 As WinForm.CheckBox = e.Form.Controls("CheckBox2")
+        ' CheckBox1 adds 经办人 under 经办人分组. CheckBox2 adds month grouping.
+        Dim CheckBox1 As WinForm.CheckBox = e.Form.Controls("CheckBox1")
+        Dim CheckBox2 As WinForm.CheckBox = e.Form.Controls("CheckBox2")
 
         If DateTimePicker1.Value Is Nothing OrElse dateTimePicker2.Value Is Nothing Then
             MessageBox.Show("请选择查询开始日期和结束日期", Vars("rjmc"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -261,7 +260,7 @@ Public Module UserCode
         End If
         ' With months on, rows read year then month, for example 年度 2, 月份 3 under one year
         ' heading.
-        If CheckBox5.Checked = True Then
+        If CheckBox2.Checked = True Then
             If CheckBox4.Checked Then
                 cb.HGroups.AddDef("审核日期", "月份")
             Else
@@ -272,7 +271,7 @@ Public Module UserCode
         End If '如果复选框选择为真;则显示月份
         cb.VGroups.AddDef("经办人分组")
 
-        If CheckBox3.Checked = True Then
+        If CheckBox1.Checked = True Then
             cb.VGroups.AddDef("经办人")
         End If
         ' 开票金额 is summed per group and shown as 金额合计.
@@ -328,11 +327,11 @@ Public Module UserCode
             ' Under "显示所有", or with no node selected, the new row gets no 分组. Otherwise 分组 takes
             ' the selected node's name.
             If DirectCast(tree.SelectedNode, CustomTreeNodeProperty).Name <> "显示所有" Then
-                Dim CreateNoName As String = DirectCast(tree.SelectedNode, CustomTreeNodeProperty).Name
+                Dim groupName As String = DirectCast(tree.SelectedNode, CustomTreeNodeProperty).Name
                 Dim r As Row = Tables("领用人维护_Table1").AddNew()
-                r.Item("分组") = CreateNoName
+                r.Item("分组") = groupName
             Else
-                Dim CreateNoName As String = DirectCast(tree.SelectedNode, CustomTreeNodeProperty).Name
+                Dim groupName As String = DirectCast(tree.SelectedNode, CustomTreeNodeProperty).Name
                 Dim r As Row = Tables("领用人维护_Table1").AddNew
             End If
         Else
@@ -371,7 +370,7 @@ Public Module UserCode
 
         ' The number record is found before any row is deleted. If no pjrk row matches the number
         ' in ComboBox2, the receipt is still deleted and only the number release is skipped.
-        Dim com As Foxtable.DataRow = DataTables("pjrk").Find("票据号 = '" & e.Form.Controls("ComboBox2").value & "'")   '筛选出当前票据
+        Dim pjdr As Foxtable.DataRow = DataTables("pjrk").Find("票据号 = '" & e.Form.Controls("ComboBox2").value & "'")   '筛选出当前票据
 
         If Vars("del_shenhedj") = False Then
             If Tables("fssr1").Current.Item("审核") = True Then
@@ -392,13 +391,13 @@ Public Module UserCode
                 Next
 
                 Tables("fssr1").Current.Delete()
-                If Not com Is Nothing Then
-                    com.Item("已开否") = False
-                    com.Item("开具单位") = Nothing
-                    com.Item("开票日期") = Nothing
-                    com.Item("金额") = Nothing
-                    com.Item("作废") = False
-                    com.Item("作废日期") = Nothing
+                If Not pjdr Is Nothing Then
+                    pjdr.Item("已开否") = False
+                    pjdr.Item("开具单位") = Nothing
+                    pjdr.Item("开票日期") = Nothing
+                    pjdr.Item("金额") = Nothing
+                    pjdr.Item("作废") = False
+                    pjdr.Item("作废日期") = Nothing
                 End If
 
                 ' The header, the child rows and the number record are saved together. The
@@ -418,13 +417,13 @@ Public Module UserCode
                     row.Delete()
                 Next
                 Tables("fssr1").Current.Delete()
-                If Not com Is Nothing Then
-                    com.Item("已开否") = False
-                    com.Item("开具单位") = Nothing
-                    com.Item("开票日期") = Nothing
-                    com.Item("金额") = Nothing
-                    com.Item("作废") = False
-                    com.Item("作废日期") = Nothing
+                If Not pjdr Is Nothing Then
+                    pjdr.Item("已开否") = False
+                    pjdr.Item("开具单位") = Nothing
+                    pjdr.Item("开票日期") = Nothing
+                    pjdr.Item("金额") = Nothing
+                    pjdr.Item("作废") = False
+                    pjdr.Item("作废日期") = Nothing
                 End If
 
                 DataTables("fssr1").Save()

@@ -348,8 +348,7 @@ Partial Public Module UserCode
             If temp_str.EndsWith(",") Then
                 temp_str = temp_str.Trim(",")
             End If
-            Dim temp As String() = temp_str.Split(",")
-            e.Form.Controls("textbox2").text = "本次批量打印的票据数为:" & temp.Length & "张"
+            e.Form.Controls("textbox2").text = "本次批量打印的票据数为:" & temp_str.Split(",").Length & "张"
         End If
     End Sub
 
@@ -357,8 +356,8 @@ Partial Public Module UserCode
     Sub AGgfYa6B8o5UYyGUS(ByVal e As Foxtable.ControlKeyPressEventArgs)
         '如果输入的是标点符号
         If Char.IsPunctuation(e.KeyChar) Then
-            ' Among punctuation, only the ASCII comma gets through. Digits and letters are not
-            ' filtered here.
+            ' Among punctuation only a comma gets through: under Option Compare Text the full-width
+            ' "，" equals "," and is turned into it. Digits and letters are not filtered here.
             If e.KeyChar <> "," Then
                 e.Cancel = True
             Else

@@ -142,7 +142,6 @@ Partial Public Module UserCode
             ' deleted but no number is released.
             Dim row1 As Foxtable.DataRow = OO_00oOO.DataTables("pjrk").Find("票据号 = '" & e.Form.Controls("ComboBox2").Value & "'", "", 0)
 
-            Dim zj As System.Collections.Generic.List(Of DataRow)
             Dim row As Foxtable.DataRow
             ' When del_shenhedj is False, audited slips cannot be deleted. Both branches unlock and
             ' delete the child lines before the header row.
@@ -156,9 +155,7 @@ Partial Public Module UserCode
 
                     ' Child rows are unlocked and deleted before the parent row, so no locked
                     ' lines stay behind for the saves that follow.
-                    zj = OO_00oOO.Tables("zjwl1").Current.DataRow.GetChildRows("zjwl2")
-
-                    For Each row In zj
+                    For Each row In OO_00oOO.Tables("zjwl1").Current.DataRow.GetChildRows("zjwl2")
                         row.Locked = False
                         row.Delete()
                     Next

@@ -296,7 +296,7 @@ CF:
     '检查身份证号码是否有效
     '18位身份证号GB11643-1999(验证方法2)
     Public Function ValidPIN(ByVal Pin As String) As Boolean
-        Dim Strong As String
+        Dim CheckCodes As String
         Dim Power(16) As Integer
         Dim Res, I, Sum As Integer
         Dim Char17 As String
@@ -304,7 +304,7 @@ CF:
             ValidPIN = False
             Exit Function
         End If
-        Strong = "10X98765432"
+        CheckCodes = "10X98765432"
         Power(0) = 7
         Power(1) = 9
         Power(2) = 10
@@ -322,7 +322,7 @@ CF:
         Power(14) = 8
         Power(15) = 4
         Power(16) = 2
-        ' Power(I) equals 2 to the power (17 − I) mod 11, and Strong maps the remainder of the
+        ' Power(I) equals 2 to the power (17 − I) mod 11, and CheckCodes maps the remainder of the
         ' weighted sum to the expected 18th character; a remainder of 2 expects X. A non-digit
         ' among the first 17 characters makes CInt throw instead of returning False.
         For I = 0 To 16
@@ -330,7 +330,7 @@ CF:
             Sum = Sum + (CInt(Char17) * Power(I))
         Next
         Res = Sum Mod 11
-        If Strong(Res) = Pin(17) Then
+        If CheckCodes(Res) = Pin(17) Then
             ValidPIN = True
         Else
             ValidPIN = False
@@ -920,8 +920,7 @@ CF:
 #Region "将字符串各单词的首字母改为大写"
     '将字符串各单词的首字母改为大写
     Function StrToTitleCase(ByVal val As String) As String
-        Dim t = System.Threading.Thread.CurrentThread.CurrentCulture.TextInfo
-        Return t.ToTitleCase(val)
+        Return System.Threading.Thread.CurrentThread.CurrentCulture.TextInfo.ToTitleCase(val)
     End Function
 #End Region
 
@@ -982,11 +981,9 @@ CF:
         Dim Numbers As String = val.ToString
         Dim RTStr As String = ""
         Dim Chi As String = "零壹贰叁肆伍陆柒捌玖拾"
-        Dim tempNum As Integer
 
         For Each x As Char In Numbers
-            tempNum = Integer.Parse(x)
-            RTStr = RTStr & Chi(tempNum)
+            RTStr = RTStr & Chi(Integer.Parse(x))
         Next
         CUNUM = RTStr
     End Function
@@ -996,11 +993,9 @@ CF:
         Dim Numbers As String = val.ToString
         Dim RTStr As String = ""
         Dim Chi As String = "零一二三四五六七八九十"
-        Dim tempNum As Integer
 
         For Each x As Char In Numbers
-            tempNum = Integer.Parse(x)
-            RTStr = RTStr & Chi(tempNum)
+            RTStr = RTStr & Chi(Integer.Parse(x))
         Next
         CLNUM = RTStr
     End Function

@@ -22,7 +22,7 @@ Namespace Foxtable
             Close()
             DataSet = New System.Data.DataSet("Project")
             For Each ds In projectXml.Elements("DataSource")
-                Dim name = CStr(ds.@Name)
+                Dim name = ds.@Name
                 Dim e As New BeforeConnectOuterDataSourceEventArgs(name, ProjectPath)
                 Host.Fire("Project", "BeforeConnectOuterDataSource", e)
                 Dim m = Regex.Match(If(e.ConnectionString, ""), "Data Source\s*=\s*([^;]+)", RegexOptions.IgnoreCase)
@@ -41,7 +41,7 @@ Namespace Foxtable
                 End If
             Next
             For Each t In projectXml.Elements("Table")
-                Dim ft = Load(CStr(t.@Name), If(t.@Source, _default))
+                Dim ft = Load(t.@Name, If(t.@Source, _default))
                 DataSet.Tables.Add(ft.BaseTable)
                 DataTables.Add(ft)
                 For Each ev In t.Elements("Event")

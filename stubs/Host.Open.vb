@@ -11,7 +11,7 @@ Namespace Foxtable
             ProjectPath = If(path.EndsWith("/"), path, path & "/")
             ProjectXml = XElement.Load(ProjectPath & "project.xml")
             For Each ev In ProjectXml.Elements("Event")
-                Bind(If(CStr(ev.@Target), "Project"), ev.@Name, ev.@Handler)
+                Bind(If(ev.@Target, "Project"), ev.@Name, ev.@Handler)
             Next
             DataStore.Open(ProjectXml)
             Tables.LoadProject()

@@ -55,10 +55,10 @@ Namespace Foxtable.XLS
 
         ''' <summary>"[col]" gives the column's value; text around fields gets their text.</summary>
         Private Shared Function Fill(text As String, r As System.Data.DataRow) As Object
-            Dim get1 = Function(m As Match) If(r.Table.Columns.Contains(m.Groups(1).Value), r(m.Groups(1).Value), DBNull.Value)
+            Dim fieldValue = Function(m As Match) If(r.Table.Columns.Contains(m.Groups(1).Value), r(m.Groups(1).Value), DBNull.Value)
             Dim whole = Regex.Match(text, "^\[([^\]]+)\]$")
-            If whole.Success Then Return get1(whole)
-            Return Regex.Replace(text, "\[([^\]]+)\]", Function(m) Convert.ToString(get1(m)))
+            If whole.Success Then Return fieldValue(whole)
+            Return Regex.Replace(text, "\[([^\]]+)\]", Function(m) Convert.ToString(fieldValue(m)))
         End Function
 
         Public Sub Save(file As String)

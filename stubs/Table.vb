@@ -734,7 +734,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ''' <summary>Arguments of the project event MainTableChanging (MainTable is already the new table).</summary>
+    ''' <summary>Arguments of the project event MainTableChanging (raised before the switch: MainTable is still the table left).</summary>
     Public Class MaintableChangingEventArgs
         Inherits EventArgs
     End Class

@@ -1,4 +1,4 @@
-// Tests of part 001's jobs H1..H7 through its forms' bindings: navigation, 收费票据 (sj1), 收据 (pj2), 选择学生,
+// Tests of part 001 through its forms' bindings: navigation, 收费票据 (sj1), 收据 (pj2), 选择学生,
 // 学生信息维护 (交款人, with an import from an .xls made here), 打印参数设置, 软件注册 and 维护收费项目.
 using System;
 using System.IO;
@@ -29,7 +29,7 @@ public static class FeeTests
         }
     }
 
-    [Test] public static void H1_Navigation()
+    [Test] public static void Navigation()
     {
         OpenProject();
         var f = Open("收费导航");
@@ -49,7 +49,7 @@ public static class FeeTests
         Check(!p.Opened, "picker closed");
     }
 
-    [Test] public static void H2_FeeReceipts()
+    [Test] public static void FeeReceipts()
     {
         OpenProject();
         T("pj1").AddNew();
@@ -95,7 +95,7 @@ public static class FeeTests
         Equal(DataRowState.Unchanged, T("pj1").DataRows[0].RowState, "pj1 saved on close");
     }
 
-    [Test] public static void H3_ReceiptLines()
+    [Test] public static void ReceiptLines()
     {
         OpenProject();
         var f = Open("收据");
@@ -112,7 +112,7 @@ public static class FeeTests
         Check(!T("pj1").HasChanges() && (string)T("pj1").DataRows[0]["姓名"] == "张三", "the typed name saved on close");
     }
 
-    [Test] public static void H4_PickStudents()
+    [Test] public static void PickStudents()
     {
         OpenProject();
         Students();
@@ -135,7 +135,7 @@ public static class FeeTests
         Check(!f.Opened, "closed");
     }
 
-    [Test] public static void H5_Students()
+    [Test] public static void StudentMaintenance()
     {
         var folder = OpenProject();
         var wb = new HSSFWorkbook();
@@ -175,7 +175,7 @@ public static class FeeTests
         Equal(0, T("交款人").DataRows.Count, "cleared");
     }
 
-    [Test] public static void H6_PrintSettings()
+    [Test] public static void PrintSettings()
     {
         OpenProject();
         var f = Open("打印参数设置");
@@ -191,7 +191,7 @@ public static class FeeTests
         Check(!f.Opened, "closed");
     }
 
-    [Test] public static void H7_Registration()
+    [Test] public static void Registration()
     {
         var folder = OpenProject();
         var m = Open("维护收费项目");

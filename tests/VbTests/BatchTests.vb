@@ -1,4 +1,4 @@
-' Tests of jobs E1-E4 (issue 7, batch issue and printing): 录入_批量 and its pickers, 批量打印, 不存档打印, fssr_DY, zjwl_DY.
+' Tests of batch issue and printing: 录入_批量 and its pickers, 批量打印, 不存档打印, fssr_DY, zjwl_DY.
 Option Explicit On
 Imports R = ReceiptTests
 
@@ -8,7 +8,7 @@ Public Class BatchTests
         p("分组一") = g1 : p("分组二") = g2 : p("缴款人") = name
     End Sub
 
-    <Test> Public Sub E1_BatchIssue()
+    <Test> Public Sub BatchIssue()
         OpenProject()
         R.Stock("01", "0005", "0006")
         Payer("一级", "2班", "王五")
@@ -72,7 +72,7 @@ Public Class BatchTests
         Next
     End Sub
 
-    <Test> Public Sub E2_BatchPrint()
+    <Test> Public Sub BatchPrint()
         OpenProject()
         For Each n In {"0001", "0002"}
             Dim r = DataTables("fssr1").AddNew()
@@ -96,7 +96,7 @@ Public Class BatchTests
         Equal("0002", t.Rows(0)("编号"))
     End Sub
 
-    <Test> Public Sub E3_NoArchivePrint()
+    <Test> Public Sub NoArchivePrint()
         OpenProject()
         Forms("不存档打印").Open()
         Dim c = R.Ctl("不存档打印", "TextBox1")
@@ -119,7 +119,7 @@ Public Class BatchTests
         Equal(4, Tables("temp_print").Rows.Count)
     End Sub
 
-    <Test> Public Sub E4_PrintPositions()
+    <Test> Public Sub PrintPositions()
         OpenProject()
         DataTables("fssr1").AddNew()("日期") = #3/15/2025#
         Forms("fssr_DY").Open()

@@ -1,6 +1,6 @@
-' Tests of part 004's shared functions (jobs I1 to I6), called as the project's expressions call them.
+' Tests of part 004's shared functions, called as the project's expressions call them.
 Public Class FunctionTests
-    <Test> Public Sub I1_ChineseMoneyAndNumbers()
+    <Test> Public Sub ChineseMoneyAndNumbers()
         OpenProject()
         Equal("壹仟贰佰叁拾肆元伍角", CUMoney("1234.50"))
         Equal("壹万零伍", CUNumber("10005"))
@@ -15,7 +15,7 @@ Public Class FunctionTests
         Equal(19, images.Images.Count)
     End Sub
 
-    <Test> Public Sub I2_ChineseDates()
+    <Test> Public Sub ChineseDates()
         Equal("贰零零贰年捌月拾捌日", CUDate(#2002-08-18#))
         Equal("二○○二年八月十八日", CLDate(#2002-08-18#))
         Equal("贰零零贰年零捌月壹拾捌日", CCDate(#2002-08-18#))
@@ -24,7 +24,7 @@ Public Class FunctionTests
         Equal("1 1 1", y & " " & m & " " & d)
     End Sub
 
-    <Test> Public Sub I3_IdentityNumbers()
+    <Test> Public Sub IdentityNumbers()
         Check(ValidPIN("11010519491231002X"), "valid number refused")
         Check(Not ValidPIN("110105194912310021"), "wrong check digit accepted")
         Check(Not ValidPIN("1101051949123100"), "short number accepted")
@@ -32,7 +32,7 @@ Public Class FunctionTests
         Equal("女", ReadSex("11010519491231002X"))
     End Sub
 
-    <Test> Public Sub I4_English()
+    <Test> Public Sub English()
         Equal("One Dollar And One Cent", EUMoney("1.01"))
         Equal("Twelve Thousand Three Hundred And Forty Five", EUNumber("12345"))
         Equal("One Quadrillion Five", EUNumber("1000000000000005"))
@@ -41,13 +41,13 @@ Public Class FunctionTests
         Equal("EUNumber不能转换超过16个有效数字的整数！", LastMessage)
     End Sub
 
-    <Test> Public Sub I5_Pinyin()
+    <Test> Public Sub Pinyin()
         Check(Asc("中"c) < 0, "not a double-byte system code page (LANG=zh_CN.GBK)")
         Equal("zhōng guóA", GetPY("中国A"))
         Equal("ab1", GetPY("ab1", True))
     End Sub
 
-    <Test> Public Sub I6_BasesFractionsText()
+    <Test> Public Sub BasesFractionsText()
         Equal("110", DecToBin(6))
         Equal("FF", DecToHex(255))
         Equal("10", DecToOct(8))

@@ -1,4 +1,4 @@
-' Tests of the maintenance jobs G1..G5: payers (交款人_学校模式, with an import from an .xls made here), the lists,
+' Tests of maintenance: payers (交款人_学校模式, with an import from an .xls made here), the lists,
 ' templates (模板设置), settings (参数配置) and registration (程序注册), which never registers.
 Imports System.IO
 Imports NPOI.HSSF.UserModel
@@ -11,7 +11,7 @@ Public Class MaintenanceTests
         End Using
     End Function
 
-    <Test> Public Sub G1_Payers()
+    <Test> Public Sub Payers()
         Dim folder = OpenProject()
         Dim wb As New HSSFWorkbook()
         Dim sh = wb.CreateSheet("jkrwh")
@@ -51,7 +51,7 @@ Public Class MaintenanceTests
         Equal(0, DataTables("jkrwh").DataRows.Count, "cleared")
     End Sub
 
-    <Test> Public Sub G2_Lists()
+    <Test> Public Sub Lists()
         OpenProject()
         Dim f = Open("计量单位维护")
         Dim n = Tables("jldw").Rows.Count
@@ -109,7 +109,7 @@ Public Class MaintenanceTests
         Equal("孙会计", DataTables("lrcz").Find("临时列名 = 'JBR' And 备注 = '默认值'")?("临时项目"), "the default moved")
     End Sub
 
-    <Test> Public Sub G3_Templates()
+    <Test> Public Sub Templates()
         OpenProject()
         Dim f = Open("模板设置")
         Equal("默认模板", f.Controls("TextBox2").Value)
@@ -145,7 +145,7 @@ Public Class MaintenanceTests
         Equal("01", f.Controls("TextBox1").Value, "the first template")
     End Sub
 
-    <Test> Public Sub G4_Settings()
+    <Test> Public Sub Settings()
         Dim folder = OpenProject()
         Dim f = Open("参数配置")
         Equal(DataTables("lsconf").Find("f_vkey='init_rowfs'")("F_val"), f.Controls("TextBox1").Text)
@@ -166,7 +166,7 @@ Public Class MaintenanceTests
         Application.DoEvents() ' the quit the exit posted
     End Sub
 
-    <Test> Public Sub G5_Registration()
+    <Test> Public Sub Registration()
         Dim folder = OpenProject()
         Dim f = Open("程序注册")
         Answer(DialogResult.OK)

@@ -1,4 +1,4 @@
-' Tests of the query jobs F1..F5: FS_查询, FS_交款人统计, FS_经办人统计, the grid exports, the item keyword filter and
+' Tests of the queries: FS_查询, FS_交款人统计, FS_经办人统计, the grid exports, the item keyword filter and
 ' the digit-only key filter.
 Public Class QueryTests
     ''' <summary>A saved receipt (fssr1) with one line (fssr2) of the given item and amount.</summary>
@@ -27,7 +27,7 @@ Public Class QueryTests
         Return CDbl(dt.Rows(dt.Rows.Count - 1)(col))
     End Function
 
-    <Test> Public Sub F1_Query()
+    <Test> Public Sub Query()
         SomeReceipts()
         Dim f = Open("FS_查询")
         Equal(2, Tables("FS_查询_Table1").Rows.Count, "this month's receipts")
@@ -43,7 +43,7 @@ Public Class QueryTests
         Equal("未注册版本不提供数据导出功能!", LastMessage)
     End Sub
 
-    <Test> Public Sub F2_PayerCrossTable()
+    <Test> Public Sub PayerCrossTable()
         SomeReceipts()
         Dim f = Open("FS_交款人统计")
         Answer(DialogResult.OK)
@@ -57,7 +57,7 @@ Public Class QueryTests
         Equal(57.0, GrandTotal("FS_交款人统计", "中学部_开票金额"))
     End Sub
 
-    <Test> Public Sub F3_AgentCrossTable()
+    <Test> Public Sub AgentCrossTable()
         SomeReceipts()
         Dim f = Open("FS_经办人统计")
         SetValues(f, "DateTimePicker1", Day1, "DateTimePicker2", Day1.AddMonths(1).AddDays(-1))
@@ -73,7 +73,7 @@ Public Class QueryTests
         Equal("请选择查询开始日期和结束日期", LastMessage)
     End Sub
 
-    <Test> Public Sub F4_ExportRefusedUnregistered()
+    <Test> Public Sub ExportRefusedUnregistered()
         OpenProject()
         For Each form In {"FS_经办人统计", "FS_交款人统计"}
             Dim f = Open(form)
@@ -83,7 +83,7 @@ Public Class QueryTests
         Next
     End Sub
 
-    <Test> Public Sub F5_KeywordAndDigitFilters()
+    <Test> Public Sub KeywordAndDigitFilters()
         OpenProject()
         For Each n In {"学费", "住宿费", "书本费"}
             DataTables("sfxm").AddNew()("项目名称") = n

@@ -1,4 +1,4 @@
-' Tests of jobs B1-B8 (issue 4, non-tax receipts): form 录入 over fssr1 / fssr1.fssr2 and the forms it opens,
+' Tests of non-tax receipts: form 录入 over fssr1 / fssr1.fssr2 and the forms it opens,
 ' driven through the forms' bindings and the tables' events.
 Option Explicit On
 
@@ -67,7 +67,7 @@ Public Class ReceiptTests
         Equal("保存成功!", LastMessage)
     End Sub
 
-    <Test> Public Sub B1_B5_AddAndSave()
+    <Test> Public Sub AddAndSave()
         NewReceipt()
         Dim r = Tables("fssr1").Current
         Equal("0005", r("编号"), "first unused bill")
@@ -106,7 +106,7 @@ Public Class ReceiptTests
         Forms("录入").Close()
     End Sub
 
-    <Test> Public Sub B2_Lines()
+    <Test> Public Sub Lines()
         NewReceipt()
         Answer(DialogResult.OK)
         Click("录入", "Button10")
@@ -135,7 +135,7 @@ Public Class ReceiptTests
         Discard()
     End Sub
 
-    <Test> Public Sub B3_PayerAndPeople()
+    <Test> Public Sub PayerAndPeople()
         NewReceipt()
         Dim p = DataTables("jkrwh").AddNew()
         p("分组一") = "一级" : p("分组二") = "2班" : p("缴款人") = "王五"
@@ -161,7 +161,7 @@ Public Class ReceiptTests
         Discard()
     End Sub
 
-    <Test> Public Sub B4_BillNumber()
+    <Test> Public Sub BillNumber()
         NewReceipt()
         Ctl("录入", "ComboBox2").OpenDropDown()
         Equal("0005|0006", Ctl("录入", "ComboBox2").ComboList)
@@ -173,7 +173,7 @@ Public Class ReceiptTests
         Discard()
     End Sub
 
-    <Test> Public Sub B5_SaveRefused()
+    <Test> Public Sub SaveRefused()
         NewReceipt()
         Ctl("录入", "ComboBox1").Value = Nothing
         Click("录入", "bc")
@@ -182,7 +182,7 @@ Public Class ReceiptTests
         Discard()
     End Sub
 
-    <Test> Public Sub B6_ModifyAndGuards()
+    <Test> Public Sub ModifyAndGuards()
         NewReceipt()
         SaveReceipt()
         Answer(DialogResult.OK)
@@ -209,7 +209,7 @@ Public Class ReceiptTests
         Tables("fssr1").Current.DataRow.Reject()
     End Sub
 
-    <Test> Public Sub B7_Audit()
+    <Test> Public Sub Audit()
         NewReceipt()
         SaveReceipt()
         Answer(DialogResult.Yes)
@@ -219,7 +219,7 @@ Public Class ReceiptTests
         Equal(DataRowState.Unchanged, r.DataRow.RowState, "saved")
     End Sub
 
-    <Test> Public Sub B7_DeleteAndBrowse()
+    <Test> Public Sub DeleteAndBrowse()
         NewReceipt()
         SaveReceipt()
         Dim d = Tables("fssr1").Current.DataRow
@@ -252,7 +252,7 @@ Public Class ReceiptTests
         Check(Forms("fssr_DY").Opened, "print positions opened")
     End Sub
 
-    <Test> Public Sub B8_Templates()
+    <Test> Public Sub Templates()
         NewReceipt()
         SaveReceipt()
         Conf("fsmbzj", "Y")

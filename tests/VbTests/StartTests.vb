@@ -1,4 +1,4 @@
-' Tests of jobs A1-A5 (issue 3, the start): open the project from a fresh copy, main form, function list, statistics
+' Tests of the start: open the project from a fresh copy, main form, function list, statistics
 ' drill-down, main table switch, backup and restore; through the project's own bindings.
 Option Explicit On
 Imports System.IO
@@ -21,7 +21,7 @@ Public Class StartTests
         Return All(c).Any(Function(x) x.Text.Contains(text))
     End Function
 
-    <Test> Public Sub A1_OpenProject()
+    <Test> Public Sub OpenFreshProject()
         Dim folder = OpenProject()
         Check(File.Exists(Path.Combine(folder, "data", "fsdata.mdb")), "data\fsdata.mdb made from the schema")
         For Each k In {"init_rowfs", "init_rowzj", "rjmc", "version"}
@@ -53,7 +53,7 @@ Public Class StartTests
         lv.PerformDoubleClick()
     End Sub
 
-    <Test> Public Sub A2_FunctionList()
+    <Test> Public Sub FunctionList()
         OpenProject()
         Forms("main").Open()
         Dim b = CType(Forms("main").Controls("ListView1").BaseControl, ListView)
@@ -65,7 +65,7 @@ Public Class StartTests
         Equal("此功能未开放....Waiting~", LastMessage)
     End Sub
 
-    <Test> Public Sub A3_StatisticsLink()
+    <Test> Public Sub StatisticsLink()
         OpenProject()
         AddReceipt("0000001", Date.Today, 50)
         AddReceipt("0000002", Date.Today.AddMonths(-1), 70)
@@ -78,7 +78,7 @@ Public Class StartTests
         Equal("0000001", t.Rows(0)("编号"))
     End Sub
 
-    <Test> Public Sub A4_MainTableSwitch()
+    <Test> Public Sub MainTableSwitch()
         OpenProject()
         Dim r = DataTables("zjwl1").AddNew()
         r("编号") = "0000009"
@@ -106,7 +106,7 @@ Public Class StartTests
         Host.Invoke(b.@Handler, Nothing)
     End Sub
 
-    <Test> Public Sub A5_BackupRestore()
+    <Test> Public Sub BackupRestore()
         Dim folder = OpenProject()
         Dim mdb = Path.Combine(folder, "data", "fsdata.mdb")
         Dim dat = Path.Combine(folder, "databak", "备份.dat")

@@ -1,9 +1,9 @@
-' Tests of the bill-stock jobs D1..D4 (票据入库列表, 批量入库, context menu "modify", 票据类型, 单位资料), and FB:
-' the few steps the forms-B tests share (open a form, click a control, set a value).
+' Tests of bill stock (票据入库列表, 批量入库, context menu "modify", 票据类型, 单位资料), and FormSteps: the few
+' steps the form tests share (open a form, click a control, set a value).
 Imports System.Reflection
 Imports WF = Foxtable.WinForm
 
-Public Module FB
+Public Module FormSteps
     Public Function Open(name As String) As WF.Form
         OO_00oOO.Forms(name).Open()
         Return OO_00oOO.Forms(name)
@@ -36,7 +36,7 @@ Public Module FB
 End Module
 
 Public Class StockTests
-    <Test> Public Sub D2_BatchStockIn()
+    <Test> Public Sub BatchStockIn()
         OpenProject()
         Dim f = StockIn("0098", "0102")
         Equal("此次入库的单据数量是:5张", f.Controls("Label1").Text)
@@ -48,7 +48,7 @@ Public Class StockTests
         Equal(Nothing, f.Controls("TextBox1").RaiseKeyPress("a"), "letter refused")
     End Sub
 
-    <Test> Public Sub D2_Refused()
+    <Test> Public Sub BatchStockInRefused()
         OpenProject()
         Dim f = Open("批量入库")
         SetValues(f, "TextBox1", "1", "TextBox2", "5")
@@ -66,7 +66,7 @@ Public Class StockTests
         Equal(n, DataTables("pjrk").DataRows.Count, "nothing stocked")
     End Sub
 
-    <Test> Public Sub D1_DeleteBatch()
+    <Test> Public Sub DeleteBatch()
         OpenProject()
         StockIn("300", "302")
         StockIn("400", "401")
@@ -92,7 +92,7 @@ Public Class StockTests
         Check(f.Opened, "exit refused while unsaved")
     End Sub
 
-    <Test> Public Sub D3_VoidAndRestore()
+    <Test> Public Sub VoidAndRestore()
         OpenProject()
         StockIn("500", "501")
         Open("票据入库列表")
@@ -122,7 +122,7 @@ Public Class StockTests
         Check(r("作废") = True, "a freed bill voided")
     End Sub
 
-    <Test> Public Sub D4_TypesAndUnits()
+    <Test> Public Sub TypesAndUnits()
         OpenProject()
         Dim f = Open("票据类型")
         Dim n = Tables("pjlx").Rows.Count

@@ -1,9 +1,9 @@
-' Tests of jobs C1-C3 (issue 5, fund-transfer vouchers): ZJWL_录入 over zjwl1 / zjwl1.zjwl2, its finder, wl_查询.
+' Tests of fund-transfer vouchers: ZJWL_录入 over zjwl1 / zjwl1.zjwl2, its finder, wl_查询.
 Option Explicit On
 Imports R = ReceiptTests
 
 Public Class VoucherTests
-    Private Shared Function Bill(no As String) As Boolean
+    Private Shared Function Issued(no As String) As Boolean
         Return CBool(DataTables("pjrk").Find("票据号='" & no & "'")("已开否"))
     End Function
 
@@ -21,7 +21,7 @@ Public Class VoucherTests
         cb.SelectedIndex = cb.Items.IndexOf(item)
     End Sub
 
-    <Test> Public Sub C1_C2_AddSaveModifyDelete()
+    <Test> Public Sub AddSaveModifyDelete()
         OpenProject()
         R.Stock("02", "1001", "1002", "1003")
         Dim v = DataTables("zjwl1").AddNew()
@@ -53,7 +53,7 @@ Public Class VoucherTests
         R.Click("ZJWL_录入", "bc")
         Equal("保存成功!", LastMessage)
         Dim b = DataTables("pjrk").Find("票据号='1001'")
-        Check(Bill("1001") AndAlso "某公司" = CStr(b("开具单位")) AndAlso CDbl(b("金额")) = 100, "bill 1001 issued")
+        Check(Issued("1001") AndAlso "某公司" = CStr(b("开具单位")) AndAlso CDbl(b("金额")) = 100, "bill 1001 issued")
         Answer(DialogResult.OK)
         R.Click("ZJWL_录入", "xg")
         Equal("当前单据已经可以修改", LastMessage)
@@ -61,7 +61,7 @@ Public Class VoucherTests
         Answer(DialogResult.OK, DialogResult.OK)
         R.Click("ZJWL_录入", "bc")
         Equal("已经将原单号:1001改为:1002", Messages(Messages.Count - 2))
-        Check(Not Bill("1001") AndAlso Bill("1002"), "1001 freed, 1002 issued")
+        Check(Not Issued("1001") AndAlso Issued("1002"), "1001 freed, 1002 issued")
         R.Click("ZJWL_录入", "zj")
         Pick("ComboBox5", "王五")
         Pick("ComboBox6", "李四")
@@ -78,10 +78,10 @@ Public Class VoucherTests
         Answer(DialogResult.Yes)
         R.Click("ZJWL_录入", "scdj")
         Equal(2, DataTables("zjwl1").DataRows.Count, "voucher deleted")
-        Check(Not Bill("1002"), "1002 freed")
+        Check(Not Issued("1002"), "1002 freed")
     End Sub
 
-    <Test> Public Sub C2_BrowseFind()
+    <Test> Public Sub BrowseFind()
         Dim folder = OpenProject()
         Forms("ZJWL_录入").Open()
         R.RaiseClick(R.Ctl("ZJWL_录入", "ComboBox1"))
@@ -113,7 +113,7 @@ Public Class VoucherTests
         Equal(0L, MaintenanceTests.Db(folder, "select count(*) from zjwl2"), "its saved line too")
     End Sub
 
-    <Test> Public Sub C3_Query()
+    <Test> Public Sub Query()
         OpenProject()
         Voucher("1001", "甲")
         Voucher("2001", "乙")
